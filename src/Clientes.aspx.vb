@@ -1,0 +1,4 @@
+Partial Public Class WFSelectorClientes
+    Inherits System.Web.UI.Page
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class WFSelectorProcesos
+    Inherits System.Web.UI.Page
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class WCArbol
+    Inherits System.Web.UI.UserControl
+
+End Class

@@ -1,0 +1,5 @@
+Public Class WFClientesForm
+    Inherits System.Web.UI.Page
+
+
+End Class
