@@ -37,7 +37,7 @@
                 </div>
             </div>
         </div>
-        <img runat="server" id="ImgCapaRecarga" class="watingImg" src="Images/ajax-loader-green-bg.gif" width="32px" height="32px" style="display: none;" />
+        <img runat="server" id="ImgCapaRecarga" class="watingImg" src="Images/ajax-loader-green-bg.gif" width="32" height="32" style="display: none;" />
     </form>
 </body>
 </html>

@@ -1,0 +1,1 @@
+<%@ Application Language="vb" Inherits="ASP.global_asax" ClassName="global_asax_aplicacion" %>

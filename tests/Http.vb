@@ -1,0 +1,73 @@
+Imports System.IO
+Imports System.Net
+Imports System.Text
+
+''' <summary>
+''' Requests pages from the program started as the README starts it (APUNTE_URL, default
+''' http://127.0.0.1:8080), keeping the session cookie between calls; redirects are not followed.
+''' </summary>
+Public Class Navegador
+    Public Shared ReadOnly Base As String = If(Environment.GetEnvironmentVariable("APUNTE_URL"), "http://127.0.0.1:8080")
+    Public Cookies As New CookieContainer
+    Public Status As Integer
+    Public Cuerpo As String
+    Public Cabeceras As WebHeaderCollection
+
+    Public ReadOnly Property Location As String
+        Get
+            Return Cabeceras("Location")
+        End Get
+    End Property
+
+    Public Function [Get](ByVal Ruta As String, Optional ByVal Extra As Dictionary(Of String, String) = Nothing) As String
+        Return Pedir("GET", Ruta, Nothing, Extra)
+    End Function
+
+    ''' <summary>Posts the form fields of the last page (hidden state included) with the given changes.</summary>
+    Public Function Post(ByVal Ruta As String, ByVal Campos As Dictionary(Of String, String), Optional ByVal Extra As Dictionary(Of String, String) = Nothing) As String
+        Dim Todos As New Dictionary(Of String, String)
+        For Each M As Match In Regex.Matches(If(Cuerpo, ""), "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim N = Regex.Match(M.Value, "name=""([^""]*)""").Groups(1).Value
+            Dim V = Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value
+            If N <> "" Then Todos(N) = WebUtility.HtmlDecode(V)
+        Next
+        For Each K In Campos.Keys
+            Todos(K) = Campos(K)
+        Next
+        Dim Datos = String.Join("&", Todos.Select(Function(P) Uri.EscapeDataString(P.Key) & "=" & Uri.EscapeDataString(P.Value)))
+        Return Pedir("POST", Ruta, Encoding.UTF8.GetBytes(Datos), Extra)
+    End Function
+
+    Private Function Pedir(ByVal Metodo As String, ByVal Ruta As String, ByVal Datos As Byte(), ByVal Extra As Dictionary(Of String, String)) As String
+        Dim R = CType(WebRequest.Create(Base & "/" & Ruta.TrimStart("/"c)), HttpWebRequest)
+        R.Method = Metodo
+        R.AllowAutoRedirect = False
+        R.CookieContainer = Cookies
+        R.Timeout = 120000
+        If Extra IsNot Nothing Then
+            For Each K In Extra.Keys
+                R.Headers(K) = Extra(K)
+            Next
+        End If
+        If Datos IsNot Nothing Then
+            R.ContentType = "application/x-www-form-urlencoded"
+            Using S = R.GetRequestStream()
+                S.Write(Datos, 0, Datos.Length)
+            End Using
+        End If
+        Dim Resp As HttpWebResponse
+        Try
+            Resp = CType(R.GetResponse(), HttpWebResponse)
+        Catch ex As WebException When ex.Response IsNot Nothing
+            Resp = CType(ex.Response, HttpWebResponse)
+        End Try
+        Using Resp
+            Status = CInt(Resp.StatusCode)
+            Cabeceras = Resp.Headers
+            Using L As New StreamReader(Resp.GetResponseStream(), Encoding.UTF8)
+                Cuerpo = L.ReadToEnd()
+            End Using
+        End Using
+        Return Cuerpo
+    End Function
+End Class
