@@ -29,7 +29,8 @@ Partial Public Class WFErr
 
     <System.Web.Services.WebMethod(EnableSession:=True)> _
     <System.Web.Script.Services.ScriptMethod(ResponseFormat:=System.Web.Script.Services.ResponseFormat.Json)> _
-    Public Function BuscarEnLog(ByVal texto As String, ByVal desde As String, hasta As String) As System.Data.DataTable
+    Public Shared Function BuscarEnLog(ByVal texto As String, ByVal desde As String, hasta As String) As System.Data.DataTable
+        Dim MiCom = CType(HttpContext.Current.Session("VariablesGlobales"), _Apunte.cComunArea)
         Try
             Dim Res = cLoggerBD.BuscarLogs(MiCom, texto, New cCIBFecha(desde, "dd/MM/yyyy", Nothing), New cCIBFecha(hasta, "dd/MM/yyyy", Nothing))
             Return Res.DataTable

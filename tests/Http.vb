@@ -13,6 +13,13 @@ Public Class Navegador
     Public Cuerpo As String
     Public Cabeceras As WebHeaderCollection
 
+    ''' <summary>The body with its HTML entities decoded.</summary>
+    Public ReadOnly Property Texto As String
+        Get
+            Return WebUtility.HtmlDecode(Cuerpo)
+        End Get
+    End Property
+
     Public ReadOnly Property Location As String
         Get
             Return Cabeceras("Location")
@@ -38,7 +45,11 @@ Public Class Navegador
         Return Pedir("POST", Ruta, Encoding.UTF8.GetBytes(Datos), Extra)
     End Function
 
-    Private Function Pedir(ByVal Metodo As String, ByVal Ruta As String, ByVal Datos As Byte(), ByVal Extra As Dictionary(Of String, String)) As String
+    Public Function PostJson(ByVal Ruta As String, ByVal Json As String) As String
+        Return Pedir("POST", Ruta, Encoding.UTF8.GetBytes(Json), Nothing, "application/json; charset=utf-8")
+    End Function
+
+    Private Function Pedir(ByVal Metodo As String, ByVal Ruta As String, ByVal Datos As Byte(), ByVal Extra As Dictionary(Of String, String), Optional ByVal Tipo As String = "application/x-www-form-urlencoded") As String
         Dim R = CType(WebRequest.Create(Base & "/" & Ruta.TrimStart("/"c)), HttpWebRequest)
         R.Method = Metodo
         R.AllowAutoRedirect = False
@@ -50,7 +61,7 @@ Public Class Navegador
             Next
         End If
         If Datos IsNot Nothing Then
-            R.ContentType = "application/x-www-form-urlencoded"
+            R.ContentType = Tipo
             Using S = R.GetRequestStream()
                 S.Write(Datos, 0, Datos.Length)
             End Using

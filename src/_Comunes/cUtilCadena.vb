@@ -7,6 +7,15 @@ Namespace _Comunes
             Return Valor.ToString.Trim = ""
         End Function
 
+        Public Function IsNotNull(ByVal Valor As Object) As Boolean
+            Return Not IsNull(Valor)
+        End Function
+
+        ''' <summary>El texto como literal de JavaScript entre la comilla dada.</summary>
+        Public Function Str2JavascriptParametro(ByVal Texto As String, ByVal Comilla As String) As String
+            Return Comilla & Web.HttpUtility.JavaScriptStringEncode(If(Texto, "")) & Comilla
+        End Function
+
     End Module
 
 End Namespace
