@@ -8,6 +8,8 @@ TOP=$(pwd)
 RUN=$TOP/.run
 PORT=${PORT:-8080}
 FCGIPORT=${FCGIPORT:-9000}
+SQLPORT=${SQLPORT:-1433}
+DBNAME=${DBNAME:-apunte}
 mkdir -p "$RUN"
 ./stop.sh >/dev/null 2>&1 || true
 
@@ -15,20 +17,20 @@ mkdir -p "$RUN"
 service postgresql start >/dev/null
 for i in $(seq 1 30); do runuser -u postgres -- pg_isready -q && break; sleep 1; done
 runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 postgres <<SQL >/dev/null
-SELECT pg_terminate_backend(pid) FROM pg_stat_activity WHERE datname = 'apunte' AND pid <> pg_backend_pid();
-DROP DATABASE IF EXISTS apunte;
+SELECT pg_terminate_backend(pid) FROM pg_stat_activity WHERE datname = '$DBNAME' AND pid <> pg_backend_pid();
+DROP DATABASE IF EXISTS $DBNAME;
 DO \$\$ BEGIN
   IF NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'apunte') THEN CREATE ROLE apunte LOGIN PASSWORD 'apunte'; END IF;
 END \$\$;
-CREATE DATABASE apunte OWNER apunte;
+CREATE DATABASE $DBNAME OWNER apunte;
 SQL
 for f in db/*.sql; do
-  [ -e "$f" ] && PGPASSWORD=apunte psql -q -h 127.0.0.1 -U apunte -v ON_ERROR_STOP=1 -f "$f" apunte >/dev/null
+  [ -e "$f" ] && PGPASSWORD=apunte psql -q -h 127.0.0.1 -U apunte -v ON_ERROR_STOP=1 -f "$f" "$DBNAME" >/dev/null
 done
 
 # SQL Server stand-in
 if [ -f stubs/SqlServer/bin/SqlServer.exe ]; then
-  nohup mono stubs/SqlServer/bin/SqlServer.exe >"$RUN/sqlserver.log" 2>&1 &
+  nohup mono stubs/SqlServer/bin/SqlServer.exe $SQLPORT >"$RUN/sqlserver.log" 2>&1 &
   echo $! >"$RUN/sqlserver.pid"
 fi
 
