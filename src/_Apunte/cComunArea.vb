@@ -251,6 +251,11 @@ Namespace _Apunte
             End Get
         End Property
 
+        ''' <summary>Direcciones que el usuario abre desde la aplicación y que se admiten con su credencial.</summary>
+        Public Sub AniadirURLHabitualParaControlDeCredenciales(ByVal Url As String)
+            If Not pUrlsHabituales.Contains(Url) Then pUrlsHabituales.Add(Url)
+        End Sub
+
         ''' <summary>Registra la salida del usuario.</summary>
         Public Sub OutFechaHora()
             If pDNI = 0 Then Exit Sub

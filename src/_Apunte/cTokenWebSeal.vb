@@ -17,7 +17,7 @@ Namespace _Apunte
             Try
                 Dim Clave = Guid.NewGuid.ToString("N")
                 pCom.BaseDatos.Ejecutar("INSERT INTO tokens (clave, contrato, tipo, caduca, servervariables) VALUES (@clave, @contrato, @tipo, @caduca, @sv)",
-                                        "@clave", Clave, "@contrato", pCom.MiContratoId, "@tipo", "webseal", "@caduca", Now.AddHours(8), "@sv", pServerVariables)
+                                        "@clave", Clave, "@contrato", pCom.MiContratoId, "@tipo", "normal", "@caduca", Now.AddHours(8), "@sv", pServerVariables)
                 _ClaveToken = Clave
                 Return True
             Catch ex As Exception

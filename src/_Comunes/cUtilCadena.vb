@@ -1,6 +1,6 @@
 Namespace _Comunes
 
-    Public Module cUtilCadena
+    Partial Public Module cUtilCadena
 
         Public Function IsNull(ByVal Valor As Object) As Boolean
             If Valor Is Nothing OrElse IsDBNull(Valor) Then Return True
