@@ -84,7 +84,8 @@ INSERT INTO sys_configuracionweb (clave, valor, habilitado, tipo, modificablexdn
     ('ASPX_DEFAULT', '', true, 1, false, 'Entrada por número de usuario y contraseña'),
     ('CONFIG_DEBUG', '500', true, 3, false, 'Modo depuración'),
     ('SEGURIDAD_SOLO_MENSAJES_CODIFICADOS', '', true, 1, false, 'Solo se muestran mensajes codificados'),
-    ('CONFIG_CULTURA', 'es-ES', true, 2, true, 'Cultura del usuario');
+    ('CONFIG_CULTURA', 'es-ES', true, 2, true, 'Cultura del usuario'),
+    ('CONFIG_PROCESO_TAMANIO_RESPUESTA', '10', true, 3, false, 'Longitud máxima de una respuesta');
 
 INSERT INTO sys_opciones (nombre, valor) VALUES ('SINC_LOG_APP', 'APUNTE');
 

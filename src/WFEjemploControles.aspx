@@ -1,0 +1,28 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="WFEjemploControles.aspx.vb" Inherits="WFEjemploControles" %>
+<%@ Register Src="~/WUCFirma.ascx" TagPrefix="uc" TagName="WUCFirma" %>
+<%@ Register Src="~/WUCResponder.ascx" TagPrefix="uc" TagName="WUCResponder" %>
+
+<!DOCTYPE html>
+<html lang="es">
+<head runat="server">
+    <meta charset="utf-8">
+    <title>Ejemplo de controles</title>
+</head>
+<body runat="server" class="body" id="Mybody">
+    <form id="form1" runat="server">
+        <input type="hidden" id="Hidden_IndicativoModal" runat="server" />
+        <asp:Button ID="ButtonAbrirFirma" runat="server" Text="Firmar" />
+        <asp:Button ID="ButtonAbrirRespuesta" runat="server" Text="Responder" />
+        <div id="Resultado" runat="server"></div>
+        <div id="PanelFirma" runat="server" style="display: none;">
+            <uc:WUCFirma ID="WUCFirma1" runat="server" />
+        </div>
+        <div id="PanelResponder" runat="server" style="display: none;">
+            <uc:WUCResponder ID="WUCResponder1" runat="server" />
+        </div>
+    </form>
+    <script type="text/javascript">
+        function AuxVolcarTextArea(id) { return true; }
+    </script>
+</body>
+</html>
