@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="WFEjemploControles.aspx.vb" Inherits="WFEjemploControles" %>
 <%@ Register Src="~/WUCFirma.ascx" TagPrefix="uc" TagName="WUCFirma" %>
 <%@ Register Src="~/WUCResponder.ascx" TagPrefix="uc" TagName="WUCResponder" %>
+<%@ Register Src="~/WUCNuevaActividad.ascx" TagPrefix="uc" TagName="WUCNuevaActividad" %>
+<%@ Register Src="~/WCArbol.ascx" TagPrefix="uc" TagName="WCArbol" %>
 
 <!DOCTYPE html>
 <html lang="es">
@@ -20,6 +22,8 @@
         <div id="PanelResponder" runat="server" style="display: none;">
             <uc:WUCResponder ID="WUCResponder1" runat="server" />
         </div>
+        <uc:WUCNuevaActividad ID="WUCNuevaActividad1" runat="server" />
+        <uc:WCArbol ID="WCArbol1" runat="server" />
     </form>
     <script type="text/javascript">
         function AuxVolcarTextArea(id) { return true; }

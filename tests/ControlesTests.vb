@@ -1,6 +1,6 @@
 Imports _Comunes
 
-''' <summary>J32, J33: the signature and reply dialogs on the example page, and the modal stack they share.</summary>
+''' <summary>J32-J34: the signature and reply dialogs on the example page, and the modal stack they share.</summary>
 Public Class ControlesTests
 
     Private Shared Function Abrir() As Navegador
@@ -14,6 +14,14 @@ Public Class ControlesTests
     Private Shared Function Modal(ByVal N As Navegador) As String
         Return Regex.Match(N.Cuerpo, "id=""Hidden_IndicativoModal""[^>]*value=""([^""]*)""").Groups(1).Value
     End Function
+
+    <Fact>
+    Public Sub ControlesDeSoloMarcado_SeMuestran()
+        Dim N = Abrir()
+        Assert.Contains("id=""WUCNuevaActividad1_NuevaActividadTitulo""", N.Cuerpo)
+        Assert.Contains("id=""WUCNuevaActividad1_SelectTipoActividad""", N.Cuerpo)
+        Assert.Contains("class=""arbol""", N.Cuerpo)
+    End Sub
 
     <Fact>
     Public Sub PilaModal_ApilaDesapilaYSeGuardaComoTexto()
