@@ -18,6 +18,12 @@ Namespace _Comunes
             If Formato = eFormatoTraza.ADINF Then Traza &= " Agente:" & Pagina.Request.UserAgent
             Return Traza
         End Function
+
+        ''' <summary>La dirección de la página sin su nombre (la carpeta de la aplicación, acabada en /).</summary>
+        Public Function UrlBase(ByVal Request As HttpRequest, ByVal NombrePagina As String) As String
+            Dim Url = Request.Url.GetLeftPart(UriPartial.Path)
+            Return Url.Substring(0, Url.LastIndexOf("/"c) + 1)
+        End Function
     End Module
 
 End Namespace
