@@ -683,7 +683,7 @@ Partial Public Class WFConfigVisib
             ' Only the working folder is removed. The .GZ file stays in TmpFiles for OpenFile to
             ' serve. Its content is a zip archive despite the extension.
             MyDi.Delete(True)
-            OpenFile(Page, NombreZip, "")
+            cUtilMisc.OpenFile(Page, NombreZip, "")
 
         Catch ex As Exception
             LogExcepcionYAlert(Me, ex, cCom, "GenerarRepositorioXML", Me, "MyBody")

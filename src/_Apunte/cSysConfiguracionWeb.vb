@@ -31,6 +31,11 @@ Namespace _Apunte
             Me.ModificableXDni = ModificableXDni
             Me.Descripcion = Descripcion
         End Sub
+
+        ''' <summary>XDNI de una fila: vacío para la aplicación (dni 0).</summary>
+        Friend Shared Function Propietario(ByVal Dni As Object) As String
+            Return If(CInt(Dni) = 0, String.Empty, Dni.ToString)
+        End Function
     End Class
 
     ''' <summary>
@@ -56,12 +61,31 @@ Namespace _Apunte
             Do Until S.EOF
                 Dim Clave = CStr(S.Campo("clave"))
                 If Items.Contains(Clave) Then Items.Remove(Clave)
-                Items.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("habilitado")), CStr(S.Campo("valor")), S.Campo("dni").ToString,
+                Items.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("habilitado")), CStr(S.Campo("valor")), cItemConfWeb.Propietario(S.Campo("dni")),
                                            CType(CInt(S.Campo("tipo")), cItemConfWeb.eTipo), CBool(S.Campo("modificablexdni")), CStr(S.Campo("descripcion"))), Clave)
                 S.Siguiente()
             Loop
             Return True
         End Function
+
+        ''' <summary>Guarda los elementos del propietario XDNI ("" la aplicación); los que no tienen Id, como filas nuevas.</summary>
+        Public Sub Save(ByVal XDNI As String)
+            For Each I As cItemConfWeb In Items
+                If I.XDNI <> XDNI Then Continue For
+                If cUtilCadena.IsNull(I.Id) Then
+                    pCom.BaseDatos.Ejecutar("INSERT INTO sys_configuracionweb (clave, valor, habilitado, dni, tipo, modificablexdni, descripcion) VALUES (@clave, @valor, @habilitado, @dni, @tipo, @modificablexdni, @descripcion)",
+                                            "@clave", I.Clave, "@valor", If(I.Value2, ""), "@habilitado", I.Value, "@dni", CInt(Val(XDNI)), "@tipo", CInt(I.Tipo),
+                                            "@modificablexdni", I.ModificableXDni, "@descripcion", If(I.Descripcion, ""))
+                Else
+                    pCom.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET valor = @valor, habilitado = @habilitado WHERE id = @id", "@valor", If(I.Value2, ""), "@habilitado", I.Value, "@id", CInt(I.Id))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Las filas de usuario sin descripción toman la de la clave común.</summary>
+        Public Sub ActualizarDescripciones()
+            pCom.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET descripcion = COALESCE((SELECT MAX(g.descripcion) FROM sys_configuracionweb g WHERE g.dni = 0 AND g.clave = sys_configuracionweb.clave), '') WHERE dni <> 0 AND descripcion = ''")
+        End Sub
     End Class
 
     ''' <summary>Visibilidades (sys_visibilidadesweb), como la configuración: Value dice si es visible.</summary>
@@ -80,16 +104,32 @@ Namespace _Apunte
 
         Public Function LoadXDNI(ByVal DNI As String) As Boolean
             Visibilidades.Clear()
-            Dim S As New cSelect_(pCom.BaseDatos, "SELECT id, clave, visible, dni FROM sys_visibilidadesweb WHERE dni = 0 OR dni = @dni ORDER BY clave, dni", "@dni", CInt(Val(DNI)))
+            Dim S As New cSelect_(pCom.BaseDatos, "SELECT id, clave, visible, dni, descripcion FROM sys_visibilidadesweb WHERE dni = 0 OR dni = @dni ORDER BY clave, dni", "@dni", CInt(Val(DNI)))
             Do Until S.EOF
                 Dim Clave = CStr(S.Campo("clave"))
                 If Visibilidades.Contains(Clave) Then Visibilidades.Remove(Clave)
-                Visibilidades.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("visible")), String.Empty, S.Campo("dni").ToString,
-                                                   cItemConfWeb.eTipo.Simple_Texto_but_checkbox, True, String.Empty), Clave)
+                Visibilidades.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("visible")), String.Empty, cItemConfWeb.Propietario(S.Campo("dni")),
+                                                   cItemConfWeb.eTipo.Simple_Texto_but_checkbox, True, CStr(S.Campo("descripcion"))), Clave)
                 S.Siguiente()
             Loop
             Return True
         End Function
+
+        Public Sub Save(ByVal XDNI As String)
+            For Each I As cItemConfWeb In Visibilidades
+                If I.XDNI <> XDNI Then Continue For
+                If cUtilCadena.IsNull(I.Id) Then
+                    pCom.BaseDatos.Ejecutar("INSERT INTO sys_visibilidadesweb (clave, visible, dni, descripcion) VALUES (@clave, @visible, @dni, @descripcion)",
+                                            "@clave", I.Clave, "@visible", I.Value, "@dni", CInt(Val(XDNI)), "@descripcion", If(I.Descripcion, ""))
+                Else
+                    pCom.BaseDatos.Ejecutar("UPDATE sys_visibilidadesweb SET visible = @visible WHERE id = @id", "@visible", I.Value, "@id", CInt(I.Id))
+                End If
+            Next
+        End Sub
+
+        Public Sub ActualizarDescripciones()
+            pCom.BaseDatos.Ejecutar("UPDATE sys_visibilidadesweb SET descripcion = COALESCE((SELECT MAX(g.descripcion) FROM sys_visibilidadesweb g WHERE g.dni = 0 AND g.clave = sys_visibilidadesweb.clave), '') WHERE dni <> 0 AND descripcion = ''")
+        End Sub
     End Class
 
     ''' <summary>Opción de la aplicación (sys_opciones).</summary>
@@ -97,10 +137,16 @@ Namespace _Apunte
     Public Class cSysOpcion
         Public ReadOnly Property Clave As String
         Public Property Valor As String
+        Public ReadOnly Property Texto As String
 
-        Public Sub New(ByVal Clave As String, ByVal Valor As String)
+        Public Sub New(ByVal Clave As String, ByVal Valor As String, Optional ByVal Texto As String = "")
             Me.Clave = Clave
             Me.Valor = Valor
+            Me.Texto = Texto
+        End Sub
+
+        Public Shared Sub UpdateXClave(ByVal BaseDatos As cbasedatos, ByVal Clave As String, ByVal Valor As String)
+            BaseDatos.Ejecutar("UPDATE sys_opciones SET valor = @valor WHERE nombre = @nombre", "@valor", If(Valor, ""), "@nombre", Clave)
         End Sub
     End Class
 
@@ -116,12 +162,20 @@ Namespace _Apunte
         ''' <summary>Las opciones, leídas de nuevo en cada llamada.</summary>
         Public Function GetTodasLasOpciones() As Collection
             pOpciones = New Collection
-            Dim S As New cSelect_(pCom.BaseDatos, "SELECT nombre, valor FROM sys_opciones ORDER BY nombre")
+            Dim S As New cSelect_(pCom.BaseDatos, "SELECT nombre, valor, texto FROM sys_opciones ORDER BY nombre")
             Do Until S.EOF
-                pOpciones.Add(New cSysOpcion(CStr(S.Campo(0)), CStr(S.Campo(1))), CStr(S.Campo(0)))
+                pOpciones.Add(New cSysOpcion(CStr(S.Campo(0)), CStr(S.Campo(1)), CStr(S.Campo(2))), CStr(S.Campo(0)))
                 S.Siguiente()
             Loop
             Return pOpciones
+        End Function
+
+        ''' <summary>Añade la opción, sin valor; False si el nombre no es válido (letras, cifras y _) o ya existe.</summary>
+        Public Function Aniadir_Opcion(ByVal Nombre As String) As Boolean
+            If Not Text.RegularExpressions.Regex.IsMatch(If(Nombre, ""), "^[A-Za-z_][A-Za-z0-9_]*$") Then Return False
+            If Not New cSelect_(pCom.BaseDatos, "SELECT nombre FROM sys_opciones WHERE UPPER(nombre) = UPPER(@nombre)", "@nombre", Nombre).EOF Then Return False
+            pCom.BaseDatos.Ejecutar("INSERT INTO sys_opciones (nombre) VALUES (@nombre)", "@nombre", Nombre)
+            Return True
         End Function
     End Class
 

@@ -1,0 +1,11 @@
+Namespace _Comunes
+
+    Partial Public Module cUtilMisc
+
+        Public Function fAux_SaltoLinea() As Control
+            Return New LiteralControl("<br />")
+        End Function
+
+    End Module
+
+End Namespace
