@@ -43,11 +43,6 @@ Namespace _Apunte
             CargarVisibilidades(True)
         End Sub
 
-        ''' <summary>Admite la dirección con la credencial de la sesión.</summary>
-        Public Sub CrearCredencial(ByVal Url As String, ByVal Parametros As String)
-            AniadirURLHabitualParaControlDeCredenciales(Url)
-        End Sub
-
     End Class
 
 End Namespace

@@ -1,0 +1,62 @@
+''' <summary>J25: the configuration page (WFConfigVisib).</summary>
+Public Class AdministracionTests
+
+    Private Shared Function Entrar(ByVal UserAlias As String) As Navegador
+        Dim N As New Navegador
+        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
+        Return N
+    End Function
+
+    ''' <summary>What a browser posts of the last page's text boxes and ticked checkboxes, with the given changes.</summary>
+    Private Shared Function Campos(ByVal N As Navegador, ByVal Cambios As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Dim D As New Dictionary(Of String, String)
+        For Each M As Match In Regex.Matches(N.Cuerpo, "<input [^>]*>")
+            Dim Nombre = Regex.Match(M.Value, "name=""([^""]+)""").Groups(1).Value
+            If M.Value.Contains("type=""text""") Then D(Nombre) = Net.WebUtility.HtmlDecode(Regex.Match(M.Value, "value=""([^""]*)""").Groups(1).Value)
+            If M.Value.Contains("type=""checkbox""") AndAlso M.Value.Contains("checked=") Then D(Nombre) = "on"
+        Next
+        For Each K In Cambios.Keys
+            If Cambios(K) Is Nothing Then D.Remove(K) Else D(K) = Cambios(K)
+        Next
+        Return D
+    End Function
+
+    <Fact>
+    Public Sub WFConfigVisib_GuardaElementoYOpcionAniadida()
+        Dim N = Entrar("admin")
+        N.Get("WFConfigVisib.aspx")
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {
+               {"TXT__CONFIG_FIRMA_CORREO", "Un saludo"}, {"CHK__CONFIG_FIRMA_CORREO", "on"},
+               {"WFOpcionesButtonGuardarCambios2.x", "1"}, {"WFOpcionesButtonGuardarCambios2.y", "1"}}))
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {{"LBOpciones", "Opciones"}}))
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {{"TxtNuevaOpcion", "SINC_LOG_APP"}, {"BtnAniadirOpcion", "Añadir opción"}}))
+        Assert.Contains("No se pudo añadir opción", N.Texto)
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {{"TxtNuevaOpcion", "OPCION_NUEVA"}, {"BtnAniadirOpcion", "Añadir opción"}}))
+        Dim Txt = Regex.Match(N.Cuerpo, "<td class="" PWTableCell "" style=""text-align:left;"">OPCION_NUEVA</td>[\s\S]*?name=""(TxtOpcion_\d+)""").Groups(1).Value
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {
+               {Txt, "valor nuevo"}, {"TxtNuevaOpcion", Nothing}, {"WFOpcionesButtonGuardarCambios2.x", "1"}, {"WFOpcionesButtonGuardarCambios2.y", "1"}}))
+
+        N.Get("WFConfigVisib.aspx")
+        Assert.Matches("<input id=""CHK__CONFIG_FIRMA_CORREO"" type=""checkbox"" name=""CHK__CONFIG_FIRMA_CORREO"" checked=""checked"" />", N.Cuerpo)
+        Assert.Contains("value=""Un saludo"" name=""TXT__CONFIG_FIRMA_CORREO""", N.Cuerpo)
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {{"LBOpciones", "Opciones"}}))
+        Assert.Matches(">OPCION_NUEVA</td>[\s\S]*?value=""valor nuevo""", N.Cuerpo)
+        N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {{"infoprevent", "0"}, {"LBOpciones", "Opciones"}}))
+        Assert.EndsWith("/WFInfo.aspx", N.Location)
+    End Sub
+
+    <Fact>
+    Public Sub WFConfigVisib_PaginaPropia_SoloLoModificable()
+        Dim N = Entrar("pepe")
+        N.Get("WFConfigVisib.aspx")
+        Assert.Equal(302, N.Status)
+        N.Get("WFConfigVisib.aspx?usr=1002")
+        Assert.Equal(200, N.Status)
+        Assert.Contains("TXT__CONFIG_CULTURA", N.Cuerpo)
+        Assert.Contains("TXT__CONFIG_FIRMA_CORREO", N.Cuerpo)
+        Assert.DoesNotContain("CONFIG_NOMBRE_DE_APLICACION", N.Cuerpo)
+        N.Get("WFConfigVisib.aspx?usr=1001")
+        Assert.Equal(302, N.Status)
+    End Sub
+
+End Class
