@@ -34,6 +34,25 @@ Namespace _Apunte
                 Return Habilitado("ASPX_WFLICENCIA")
             End Get
         End Property
+
+        Private ReadOnly Property Cultura As Globalization.CultureInfo
+            Get
+                Return New Globalization.CultureInfo(Get_ConfigValue2String("CONFIG_CULTURA", "es-ES"))
+            End Get
+        End Property
+
+        Public ReadOnly Property FormatoFecha As String
+            Get
+                Return Cultura.DateTimeFormat.ShortDatePattern
+            End Get
+        End Property
+
+        Public ReadOnly Property FormatoFechaHora As String
+            Get
+                Return Cultura.DateTimeFormat.ShortDatePattern & " " & Cultura.DateTimeFormat.ShortTimePattern
+            End Get
+        End Property
+
     End Class
 
 End Namespace
