@@ -7,7 +7,6 @@ Namespace _Apunte
     ''' Solicitud de licencia (tabla sys_licrequest): el XML &lt;SolicitudLicencia&gt; que se envía al
     ''' fabricante y, cuando llega, la licencia por proyectos que la atiende.
     ''' </summary>
-    <Serializable>
     Public Class cLicRequest
         Private pSolicitud As String = String.Empty
         Private pLicencia As String = String.Empty
