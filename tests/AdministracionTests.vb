@@ -1,10 +1,15 @@
-''' <summary>J25: the configuration page (WFConfigVisib).</summary>
+''' <summary>J24, J25: the SQL console (WFSelectorGeneral) and the configuration page (WFConfigVisib).</summary>
 Public Class AdministracionTests
 
     Private Shared Function Entrar(ByVal UserAlias As String) As Navegador
         Dim N As New Navegador
         N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
         Return N
+    End Function
+
+    ''' <summary>The name of the submit button with that text on the last page.</summary>
+    Private Shared Function Boton(ByVal N As Navegador, ByVal Texto As String) As String
+        Return Regex.Match(N.Cuerpo, "<input type=""submit"" name=""([^""]+)"" value=""" & Texto & """").Groups(1).Value
     End Function
 
     ''' <summary>What a browser posts of the last page's text boxes and ticked checkboxes, with the given changes.</summary>
@@ -20,6 +25,54 @@ Public Class AdministracionTests
         Next
         Return D
     End Function
+
+    Private Shared Function Consola(ByVal N As Navegador, ByVal Sql As String, ByVal Texto As String) As String
+        Return N.Post("WFSelectorGeneral.aspx", New Dictionary(Of String, String) From {{"txtSqlTextArea", Sql}, {Boton(N, Texto), Texto}})
+    End Function
+
+    <Fact>
+    Public Sub WFSelectorGeneral_TrasCuatroClicsEjecutaConsultasConfirmaCambiosYExporta()
+        Dim N = Entrar("admin")
+        N.Get("WFSelectorGeneral.aspx")
+        For i = 1 To 5
+            Assert.DoesNotContain("txtSqlTextArea", N.Cuerpo)
+            N.Post("WFSelectorGeneral.aspx", New Dictionary(Of String, String) From {{"ButtonRet", "Volver"}})
+        Next
+        Assert.Contains("txtSqlTextArea", N.Cuerpo)
+
+        Consola(N, "SELECT alias FROM usuarios ORDER BY dni", "Ejecutar")
+        Assert.Matches("<td class="" PWTableCell "">admin</td>[\s\S]*>pepe<", N.Cuerpo)
+
+        Consola(N, "DROP TABLE sys_log", "Ejecutar")
+        Assert.Contains("No está permitido ejecutar consultas con drop", N.Texto)
+
+        Consola(N, "UPDATE sys_opciones SET texto = 'CONSOLA' WHERE nombre = 'SINC_LOG_APP'", "Ejecutar")
+        Assert.Contains("La consulta Modificará 1 Registros", N.Texto)
+        Consola(N, "SELECT texto FROM sys_opciones WHERE nombre = 'SINC_LOG_APP'", "Confimar")
+        Assert.Contains("se ha modificado la sql verificada", N.Texto)
+        Consola(N, "UPDATE sys_opciones SET texto = 'CONSOLA' WHERE nombre = 'SINC_LOG_APP'", "Ejecutar")
+        Consola(N, "UPDATE sys_opciones SET texto = 'CONSOLA' WHERE nombre = 'SINC_LOG_APP'", "Confimar")
+        Consola(N, "SELECT texto FROM sys_opciones WHERE nombre = 'SINC_LOG_APP'", "Ejecutar")
+        Assert.Contains(">CONSOLA</td>", N.Cuerpo)
+
+        Consola(N, "SELECT alias, email FROM usuarios WHERE dni = 1002", "Excel")
+        Dim Src = Regex.Match(N.Cuerpo, "<iframe id=""IfrDnx""[^>]*src=""\./([^""]+)""").Groups(1).Value
+        N.Get(Net.WebUtility.HtmlDecode(Src))
+        Assert.Equal("application/vnd.ms-excel", N.Cabeceras("Content-Type").Split(";"c)(0))
+        Assert.Contains("<td>pepe</td><td>pepe@apunte.local</td>", N.Cuerpo)
+    End Sub
+
+    <Fact>
+    Public Sub WFSelectorGeneral_SinSuperadministrador_NoSeDesbloquea()
+        Dim N = Entrar("pepe")
+        N.Get("WFSelectorGeneral.aspx")
+        For i = 1 To 5
+            N.Post("WFSelectorGeneral.aspx", New Dictionary(Of String, String) From {{"ButtonRet", "Volver"}})
+        Next
+        Assert.DoesNotContain("txtSqlTextArea", N.Cuerpo)
+        N.Get("xls/WFSGExcel.aspx")
+        Assert.Equal(302, N.Status)
+    End Sub
 
     <Fact>
     Public Sub WFConfigVisib_GuardaElementoYOpcionAniadida()

@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="WFSGExcel.aspx.vb" Inherits="WFSGExcel" %>
