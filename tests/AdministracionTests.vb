@@ -1,3 +1,5 @@
+Imports _Apunte
+
 ''' <summary>J24, J25: the SQL console (WFSelectorGeneral) and the configuration page (WFConfigVisib).</summary>
 Public Class AdministracionTests
 
@@ -110,6 +112,21 @@ Public Class AdministracionTests
         Assert.DoesNotContain("CONFIG_NOMBRE_DE_APLICACION", N.Cuerpo)
         N.Get("WFConfigVisib.aspx?usr=1001")
         Assert.Equal(302, N.Status)
+    End Sub
+
+    <Fact>
+    Public Sub Configuracion_GuardadaParaOtroPropietario_EsFilaNuevaYLaComunQueda()
+        Dim Conf As New cSysConfiguracionWeb(NuevoComunArea())
+        Conf.LoadXDNI("1002")
+        Dim Item = CType(Conf.Items("CONFIG_FIRMA_CORREO"), cItemConfWeb)
+        Assert.Equal("", Item.XDNI)
+        Item.Value2 = "Saludos de Pepe" : Item.Id = "" : Item.XDNI = "1002"
+        Conf.Save("1002")
+        Conf.LoadXDNI("1002")
+        Item = CType(Conf.Items("CONFIG_FIRMA_CORREO"), cItemConfWeb)
+        Assert.Equal({"1002", "Saludos de Pepe"}, {Item.XDNI, Item.Value2})
+        Conf.LoadComunes()
+        Assert.NotEqual("Saludos de Pepe", CType(Conf.Items("CONFIG_FIRMA_CORREO"), cItemConfWeb).Value2)
     End Sub
 
 End Class
