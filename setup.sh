@@ -1,14 +1,15 @@
 #!/usr/bin/env bash
 # Installs what the build, the start and the tests need on a new machine (Debian, as root):
-# Mono with its FastCGI server, nginx, PostgreSQL, the NuGet packages and the npm front-end libraries.
+# Mono with its FastCGI server, nginx, PostgreSQL, slapd, the NuGet packages and the npm front-end libraries.
 set -e
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive
 apt-get update -qq
-apt-get install -y -qq mono-devel mono-fastcgi-server4 nginx-light postgresql curl >/dev/null
+apt-get install -y -qq mono-devel mono-fastcgi-server4 nginx-light postgresql slapd curl >/dev/null
 dotnet restore src/App.vbproj >/dev/null
 dotnet restore tests/Tests.vbproj >/dev/null
 [ -f stubs/SqlServer/SqlServer.vbproj ] && dotnet restore stubs/SqlServer/SqlServer.vbproj >/dev/null
+dotnet restore stubs/ServiciosAcceso/ServiciosAcceso.vbproj >/dev/null
 npm ci --no-audit --no-fund >/dev/null
 mkdir -p src/Js/jquery src/Js/twbs/bootstrap-3.3.5 src/Js/moment
 cp node_modules/jquery/dist/jquery.min.js src/Js/jquery/jquery-1.12.3.min.js

@@ -10,8 +10,12 @@ PORT=${PORT:-8080}
 FCGIPORT=${FCGIPORT:-9000}
 SQLPORT=${SQLPORT:-1433}
 DBNAME=${DBNAME:-apunte}
+LDAPPORT=${LDAPPORT:-3389}
+SERVICIOSPORT=${SERVICIOSPORT:-3390}
 mkdir -p "$RUN"
+SLAPD_ANTERIOR=$(cat "$RUN/slapd.pid" 2>/dev/null || true)
 ./stop.sh >/dev/null 2>&1 || true
+while [ -n "$SLAPD_ANTERIOR" ] && kill -0 "$SLAPD_ANTERIOR" 2>/dev/null; do sleep 0.2; done
 
 # PostgreSQL
 service postgresql start >/dev/null
@@ -25,13 +29,23 @@ END \$\$;
 CREATE DATABASE $DBNAME OWNER apunte;
 SQL
 for f in db/*.sql; do
-  [ -e "$f" ] && PGPASSWORD=apunte psql -q -h 127.0.0.1 -U apunte -v ON_ERROR_STOP=1 -f "$f" "$DBNAME" >/dev/null
+  [ -e "$f" ] && PGPASSWORD=apunte psql -q -h 127.0.0.1 -U apunte -v ON_ERROR_STOP=1 -v LDAPPORT=$LDAPPORT -v SERVICIOSPORT=$SERVICIOSPORT -f "$f" "$DBNAME" >/dev/null
 done
 
 # SQL Server stand-in
 if [ -f stubs/SqlServer/bin/SqlServer.exe ]; then
   nohup mono stubs/SqlServer/bin/SqlServer.exe $SQLPORT >"$RUN/sqlserver.log" 2>&1 &
   echo $! >"$RUN/sqlserver.pid"
+fi
+
+# LDAP directory (slapd) with the people of host/ldap/personas.ldif, and the sign-in services stand-in
+rm -rf "$RUN/ldap" && mkdir -p "$RUN/ldap/datos"
+sed -e "s#@DIR@#$RUN/ldap#g" -e "s#@RUN@#$RUN#g" host/ldap/slapd.conf >"$RUN/ldap/slapd.conf"
+slapadd -q -f "$RUN/ldap/slapd.conf" -l host/ldap/personas.ldif
+slapd -f "$RUN/ldap/slapd.conf" -h "ldap://127.0.0.1:$LDAPPORT/"
+if [ -f stubs/ServiciosAcceso/bin/ServiciosAcceso.exe ]; then
+  nohup mono stubs/ServiciosAcceso/bin/ServiciosAcceso.exe $SERVICIOSPORT 127.0.0.1:$LDAPPORT >"$RUN/servicios.log" 2>&1 &
+  echo $! >"$RUN/servicios.pid"
 fi
 
 # ASP.NET under Mono (stubs/vbnc compiles the markup)

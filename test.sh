@@ -5,6 +5,7 @@ set -e
 cd "$(dirname "$0")"
 dotnet build -nologo -v q src/App.vbproj
 [ -f stubs/SqlServer/SqlServer.vbproj ] && dotnet build -nologo -v q stubs/SqlServer/SqlServer.vbproj
+dotnet build -nologo -v q stubs/ServiciosAcceso/ServiciosAcceso.vbproj
 dotnet build -nologo -v q tests/Tests.vbproj
 ./start.sh
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)

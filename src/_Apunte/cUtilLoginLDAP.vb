@@ -46,9 +46,8 @@ Namespace _Apunte
                     MensajeTraza = "LDAP: " & Usuario & " no está en " & Dominio
                     Return False
                 End If
-                Using E As New DirectoryEntry(Ruta(DN), DN, Password, Autenticacion())
-                    E.RefreshCache(New String() {"objectClass"})
-                End Using
+                Dim E As New DirectoryEntry(Ruta(DN), DN, Password, Autenticacion())
+                E.RefreshCache(New String() {"objectClass"})
                 Mensaje = String.Empty
                 MensajeUsuario = String.Empty
                 MensajeTraza = "LDAP: validado " & DN
@@ -71,12 +70,12 @@ Namespace _Apunte
             Return R.Path.Substring(R.Path.IndexOf("/"c, R.Path.IndexOf("//") + 2) + 1)
         End Function
 
+        ''' <summary>
+        ''' Las entradas no se cierran con Dispose: en Mono, cerrar la conexión bajo su hilo lector termina el
+        ''' proceso; el servidor cierra las conexiones ociosas.
+        ''' </summary>
         Protected Function BuscarEntrada(ByVal Base As String, ByVal Filtro As String) As SearchResult
-            Using Raiz As New DirectoryEntry(Ruta(Base), Nothing, Nothing, Autenticacion())
-                Using Buscador As New DirectorySearcher(Raiz, Filtro)
-                    Return Buscador.FindOne()
-                End Using
-            End Using
+            Return New DirectorySearcher(New DirectoryEntry(Ruta(Base), Nothing, Nothing, Autenticacion()), Filtro).FindOne()
         End Function
 
         ''' <summary>Entrada de la persona con uid=usuario bajo el dominio (cn, givenName, sn, mail, employeeNumber...), o Nothing.</summary>

@@ -24,18 +24,15 @@ Namespace SaludMadridLDAP
             If String.IsNullOrEmpty(Usuario) OrElse String.IsNullOrEmpty(Password) Then Return False
             Try
                 Dim Filtro As String = "(uid=" & Usuario.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & ")"
-                Dim R As SearchResult
-                Using Raiz As New DirectoryEntry(Ruta & Valores(1).Trim, Nothing, Nothing, Tipo), B As New DirectorySearcher(Raiz, Filtro)
-                    R = B.FindOne()
-                End Using
+                ' Entries are not disposed: under Mono, closing the connection under its reader thread ends the process.
+                Dim R As SearchResult = New DirectorySearcher(New DirectoryEntry(Ruta & Valores(1).Trim, Nothing, Nothing, Tipo), Filtro).FindOne()
                 If R Is Nothing Then
                     MensajeTraza = Usuario & " no está en el directorio"
                     Return False
                 End If
                 Dim DN As String = R.Path.Substring(Ruta.Length)
-                Using E As New DirectoryEntry(Ruta & DN, DN, Password, Tipo)
-                    E.RefreshCache(New String() {"objectClass"})
-                End Using
+                Dim E As New DirectoryEntry(Ruta & DN, DN, Password, Tipo)
+                E.RefreshCache(New String() {"objectClass"})
                 Mensaje = String.Empty
                 MensajeTraza = "Validado " & DN
                 Return True
