@@ -31,7 +31,7 @@ CREATE TABLE sys_formularioscampos (
 );
 
 -- Búsquedas sobre una tabla: su formulario de criterios y la consulta de los id, que recibe cada
--- criterio como parámetro @columna (NULL si está vacío).
+-- criterio como parámetro @columna (texto vacío, o fecha NULL, si no se da).
 CREATE TABLE sys_busquedas (
     id serial PRIMARY KEY,
     tabla varchar(100) NOT NULL,
@@ -66,10 +66,12 @@ INSERT INTO sys_formularioscampos (formulario, orden, etiqueta, tipo, tamano, ta
     (3, 2, '¬Hasta', 'fecha', 150, 'agenda_criterios', 'hasta');
 
 INSERT INTO sys_busquedas (id, tabla, texto, formulario, sqlids) VALUES
-    (1, 'Agenda', '¬Por asunto y estado', 'BusquedaAgenda',
-     'SELECT id FROM agenda WHERE (@asunto IS NULL OR asunto ILIKE ''%'' || @asunto || ''%'') AND (@estado IS NULL OR estado = @estado) ORDER BY id'),
-    (2, 'Agenda', '¬Por fecha', 'BusquedaAgendaFechas',
-     'SELECT id FROM agenda WHERE (@desde IS NULL OR fecha >= @desde) AND (@hasta IS NULL OR fecha < @hasta + 1) ORDER BY id');
+    (1, 'Agenda', 'Por asunto y estado', 'BusquedaAgenda',
+     'SELECT id FROM agenda WHERE (COALESCE(CAST(@asunto AS text), '''') = '''' OR asunto ILIKE ''%'' || CAST(@asunto AS text) || ''%'')
+        AND (COALESCE(CAST(@estado AS text), '''') = '''' OR estado = CAST(@estado AS text)) ORDER BY id'),
+    (2, 'Agenda', 'Por fecha', 'BusquedaAgendaFechas',
+     'SELECT id FROM agenda WHERE (CAST(@desde AS timestamp) IS NULL OR fecha >= CAST(@desde AS timestamp))
+        AND (CAST(@hasta AS timestamp) IS NULL OR fecha < CAST(@hasta AS timestamp) + interval ''1 day'') ORDER BY id');
 SELECT setval('sys_busquedas_id_seq', 2);
 
 INSERT INTO agenda (id, contrato, asunto, descripcion, fecha, estado) VALUES

@@ -38,12 +38,12 @@ Namespace _Apunte
             End If
         End Sub
 
-        ''' <summary>El valor como parámetro: vacío es NULL y una fecha va como fecha.</summary>
+        ''' <summary>El valor como parámetro: una fecha va como fecha, o NULL si está vacía.</summary>
         Friend ReadOnly Property ValorParaBD As Object
             Get
+                If TipoElementoDiseno <> eTipoElementoDiseno.Fecha Then Return Valor
                 If cUtilCadena.IsNull(Valor) Then Return DBNull.Value
-                If TipoElementoDiseno = eTipoElementoDiseno.Fecha Then Return CDate(Valor)
-                Return Valor
+                Return CDate(Valor)
             End Get
         End Property
     End Class
