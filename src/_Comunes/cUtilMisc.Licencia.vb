@@ -9,12 +9,6 @@ Namespace _Comunes
             Return IO.Directory.CreateDirectory(IO.Path.Combine(PhysicalApplicationPath, "TmpFiles")).FullName
         End Function
 
-        ''' <summary>El parámetro de la petición sin más caracteres que letras, cifras y _ - . , @ y espacio.</summary>
-        Public Function SaniticeParametro(ByVal Valor As String) As String
-            If Valor Is Nothing Then Return Nothing
-            Return Text.RegularExpressions.Regex.Replace(Valor, "[^\w\-\.,@ ]", "")
-        End Function
-
     End Module
 
 End Namespace
