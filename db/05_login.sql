@@ -76,5 +76,10 @@ INSERT INTO sys_idioma (textoes, textoen) VALUES
     ('Confirmar password', 'Confirm password'),
     ('Usuario o contraseña incorrectos', 'Wrong user or password'),
     ('El usuario debe ser un dato numérico', 'The user must be a number'),
-    ('El usuario no tiene acceso a la aplicación', 'The user has no access to the application')
+    ('El usuario no tiene acceso a la aplicación', 'The user has no access to the application'),
+    ('No hay ningún usuario con ese eMail', 'There is no user with that e-mail'),
+    ('Se le ha enviado un correo con las instrucciones para reestablecer la contraseña', 'An e-mail with the instructions to reset the password has been sent to you')
 ON CONFLICT DO NOTHING;
+
+-- DefWSControl toma iv-user sin la clave; habilitada, la entrada de Default.aspx sería por cabecera.
+UPDATE sys_configuracionweb SET habilitado = false WHERE clave = 'ASPX_DEFALIAS' AND dni = 0;

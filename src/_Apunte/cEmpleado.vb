@@ -11,6 +11,7 @@ Namespace _Apunte
         Public ReadOnly Property NbAlias As String = String.Empty
         Public ReadOnly Property NombreCompleto As String = String.Empty
         Public ReadOnly Property Idioma As String = "es"
+        Public ReadOnly Property PreferenciasDeUsuario As New cPreferenciasDeUsuario
 
         Public Sub New(ByVal Com As cComunArea)
             pCom = Com

@@ -13,7 +13,7 @@ Namespace _Comunes
         ''' </summary>
         Public Function ConexionesAgrupadasALaBaseDeDatos() As SortedList
             Dim Servidores As New SortedList
-            For Each Clave As String In ConfigurationManager.AppSettings.AllKeys
+            For Each Clave As String In ConfigurationManager.AppSettings.Keys
                 If Not Clave.StartsWith("Conexion_", StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim App = Clave.Substring("Conexion_".Length)
                 Dim Cadena As New SqlConnectionStringBuilder(ConfigurationManager.AppSettings(Clave))

@@ -1,0 +1,129 @@
+Imports System.Configuration
+Imports System.Web
+Imports _Apunte
+Imports _Comunes
+
+''' <summary>J2-J9: the sign-in rules behind the licence check, in-process (Default.aspx stops at cCheckLc).</summary>
+Public Class LoginTests
+
+    ''' <summary>Mono's System.Web reads its configuration (HttpCookie does) from the application's folder.</summary>
+    Shared Sub New()
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+    End Sub
+
+    Friend Shared Sub Fijar(ByVal Com As cComunArea, ByVal Clave As String, ByVal Habilitado As Boolean, Optional ByVal Valor As String = "")
+        Dim Items = Com.Configuracion.Items
+        If Items.Contains(Clave) Then Items.Remove(Clave)
+        Items.Add(New cItemConfWeb("0", Clave, Habilitado, Valor, "0", cItemConfWeb.eTipo.Texto_but_Chk, False, ""), Clave)
+    End Sub
+
+    Private Shared Function Validar(ByVal Com As cComunArea, ByVal Log As cLogin, ByVal Dni As String, ByVal Password As String, ByRef Mensaje As String, Optional ByVal DetectarSinPassword As Boolean = True) As Boolean
+        Mensaje = ""
+        Return Log.ValidarLogin_XDNI(Dni, Password, "PLANWEB", "", "PLANWEB.login", DetectarSinPassword, False, Mensaje, "ASPX_DEFAULT")
+    End Function
+
+    <Fact>
+    Public Sub UsuarioNumerico_Alias_YPasswordIncorrecta()
+        Dim Com = NuevoComunArea(), Log As New cLogin(Com, Nothing), Mensaje = ""
+        Assert.True(Validar(Com, Log, "1002", "pepe123", Mensaje))
+        Assert.False(Validar(Com, Log, "1002", "otra", Mensaje))
+        Assert.Equal("Usuario o contraseña incorrectos", Com.GetWord(Mensaje))
+        Assert.False(Validar(Com, Log, "pepe", "pepe123", Mensaje))
+        Dim Us As New cUsuario(Com.BaseDatos)
+        Assert.True(Us.LoadXAlias("PEPE"))
+        Assert.True(Validar(Com, Log, Us.DNI, "pepe123", Mensaje))
+        Assert.False(Log.ForzarCambioPassword)
+    End Sub
+
+    <Fact>
+    Public Sub UsuarioSinPassword_NoEntra_YCambioForzado()
+        Dim Com = NuevoComunArea(), Log As New cLogin(Com, Nothing), Mensaje = ""
+        Assert.False(Validar(Com, Log, "1004", "", Mensaje))
+        Assert.True(Log.SinPassWord)
+        Assert.False(Validar(Com, Log, "1004", "", Mensaje, False))
+        Assert.False(Log.SinPassWord)
+        Assert.True(Validar(Com, Log, "1005", "caducado123", Mensaje))
+        Assert.True(Log.ForzarCambioPassword)
+    End Sub
+
+    <Fact>
+    Public Sub RecordarCredenciales_CookiePWLCifradaYCaducable()
+        HttpContext.Current = New HttpContext(New HttpRequest("Default.aspx", "http://127.0.0.1/Default.aspx", ""), New HttpResponse(New IO.StringWriter))
+        Try
+            Assert.True(Double.TryParse("30", cUtilCookies.MinutosDeVida))
+            Dim Valor = cUtilCrypto.Encrypt("1002&pepe123", "CHANGE_ME_LOGIN_PASSPHRASE", "CHANGE_ME_LOGIN_SALT", 2, "CHANGE_ME_LOGIV1", _UtilCr.cUtilCr.KeysizeValue.n2048, "")
+            cUtilCookies.Escribir("PWL", Valor)
+            Dim C = HttpContext.Current.Response.Cookies("PWL")
+            Assert.DoesNotContain("pepe", C.Value)
+            Assert.InRange(C.Expires, Now.AddMinutes(29), Now.AddMinutes(31))
+            Assert.Equal("1002&pepe123", cUtilCrypto.Decrypt(C.Value, "CHANGE_ME_LOGIN_PASSPHRASE", "CHANGE_ME_LOGIN_SALT", 2, "CHANGE_ME_LOGIV1", _UtilCr.cUtilCr.KeysizeValue.n2048, ""))
+            Assert.Equal("", cUtilCrypto.Decrypt(C.Value, "CHANGE_ME_APP_PASSPHRASE", "CHANGE_ME_APP_SALT", 2, "CHANGE_ME_APPIV1", _UtilCr.cUtilCr.KeysizeValue.n2048, ""))
+            HttpContext.Current.Request.Cookies.Add(New HttpCookie("PWL", Valor))
+            Assert.Equal(Valor, cUtilCookies.Leer("PWL"))
+            cUtilCookies.Expirar("PWL", False)
+            Assert.True(HttpContext.Current.Response.Cookies("PWL").Expires < Now)
+            Assert.Equal("", cUtilCookies.Leer("PWL3"))
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Captcha_ComparaLaRespuestaConElHashDelNavegador()
+        ' Hashes computed by JsLibs/realPerson/jquery.realperson.js for "ABCDE" and "ZZZZZ" with the salt 123456.
+        Dim Cap As New ASP8.cCaptcha("123456", 5, "alphabetic")
+        Cap.HashValue = "1176511113"
+        Assert.True(Cap.ValidarCaptcha("abcde"))
+        Assert.False(Cap.ValidarCaptcha("abcdf"))
+        Assert.False(Cap.ValidarCaptcha(""))
+        Cap.HashValue = "-1031217348"
+        Assert.True(Cap.ValidarCaptcha(" ZZZZZ "))
+        Assert.False(New ASP8.cCaptcha("654321", 5, "alphabetic") With {.HashValue = "-1031217348"}.ValidarCaptcha("ZZZZZ"))
+        Dim Script = Cap.GetScript("Obtener otro código", "txtCapture")
+        Assert.Contains("$('#txtCapture').realperson({length:5,chars:'ABCDEFGHIJKLMNOPQRSTUVWXYZ'", Script)
+        Assert.Contains("hashName:'txtCaptureCap'", Script)
+    End Sub
+
+    <Fact>
+    Public Sub SelectorDeBaseDeDatos_AgrupaLasConexionesPorServidor()
+        Dim Grupos = cUtilMisc.ConexionesAgrupadasALaBaseDeDatos()
+        Assert.Equal({"SRV1,1433", "ZZZ"}, Grupos.Keys.Cast(Of String))
+        Dim Srv1 = CType(Grupos("SRV1,1433"), SortedList)
+        Assert.Equal({"dos", "uno"}, Srv1.Keys.Cast(Of String))
+        Assert.Equal("uno (bd1)", Srv1("uno"))
+    End Sub
+
+    <Fact>
+    Public Sub Desarrollador_PorUsuarioYPassword()
+        Dim Com = NuevoComunArea()
+        Dim D As New cDesarrollador(Com)
+        Assert.False(D.LoadXUsuarioPassword("dev", "mala"))
+        Assert.True(D.LoadXUsuarioPassword("DEV", "dev123"))
+        Assert.Equal("Desarrollador de pruebas", D.Nombre)
+        Assert.Equal("Desarrollador", New cDesarrolladorXDefecto(Com).Nombre)
+    End Sub
+
+    <Fact>
+    Public Sub TipoVal_AliasDeCabecera_UsuarioPorDefecto_YDeshabilitado()
+        Dim Com = NuevoComunArea()
+        Assert.Equal("ASPX_DEFAULT", Com.EstablecerTipoVal())
+        Assert.True(Com.MostarPantallaDeLogin(False))
+        Fijar(Com, "ASPX_DEFAULT_PLAN_ALIAS", True)
+        Assert.Equal("ASPX_DEFAULT_PLAN_ALIAS", Com.EstablecerTipoVal())
+        Fijar(Com, "ASPX_DEFALIAS", True, "iv-user")
+        Assert.Equal("ASPX_DEFALIAS", Com.EstablecerTipoVal())
+        Assert.True(Com.MostarPantallaDeLogin(False))
+        Fijar(Com, "ASPX_DEFAULT", False)
+        Fijar(Com, "ASPX_DEFAULT_PLAN_ALIAS", False)
+        Assert.False(Com.MostarPantallaDeLogin(False))
+        Assert.True(Com.MostarPantallaDeLogin(True))
+        Fijar(Com, "ASPX_DEFNVMODE", True, "1002")
+        Assert.Equal("ASPX_DEFALIAS", Com.EstablecerTipoVal())
+        Fijar(Com, "ASPX_DEFALIAS", False)
+        Assert.Equal("ASPX_DEFNVMODE", Com.EstablecerTipoVal())
+        Fijar(Com, "ASPX_DISABLED", True)
+        Assert.Equal("ASPX_DISABLED", Com.EstablecerTipoVal())
+    End Sub
+
+End Class

@@ -1,0 +1,91 @@
+Imports _Apunte
+
+''' <summary>J1, J12, J13: the licence check in front of Default.aspx, the password pages and the password rules.</summary>
+Public Class PasswordTests
+
+    ''' <summary>A session that has been through Default.aspx, which stops at the licence check.</summary>
+    Private Shared Function PasarPorLaEntrada() As Navegador
+        Dim N As New Navegador
+        N.Get("Default.aspx")
+        Return N
+    End Function
+
+    <Fact>
+    Public Sub Default_SinLicencia_HaceLoQueDiceElChequeo()
+        Dim N = PasarPorLaEntrada()
+        Assert.Equal(302, N.Status)
+        Assert.EndsWith("/WFLicencia.aspx?app=apunte", N.Location)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultNew_CambiaLaPassword_YLaNuevaValida()
+        Dim Com = NuevoComunArea()
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = 'maria123' WHERE dni = 1006")
+        Dim N = PasarPorLaEntrada()
+        N.Get("DefaultNew.aspx")
+        Assert.Contains("La contraseña nueva debe tener al menos 8 caracteres", N.Texto)
+        Dim Cambiar = Function(Vieja As String, Nueva As String, Confirmada As String) N.Post("DefaultNew.aspx", New Dictionary(Of String, String) From {
+            {"TextBoxUser", "1006"}, {"VTextBoxOldPass", Vieja}, {"VTextBoxPass", Nueva}, {"VTextBoxPassConfirm", Confirmada}, {"ButtonAceptarLogin", "Aceptar"}})
+        Cambiar("maria123", "Ab1", "Ab1")
+        Assert.Contains("La nueva contraseña es demasiado corta", N.Texto)
+        Cambiar("maria123", "abcdefgh", "abcdefgh")
+        Assert.Contains("no cumple con los requisitos de complejidad", N.Texto)
+        Cambiar("maria123", "Maria2024", "Maria2025")
+        Assert.Contains("La confirmación de la password no coincide", N.Texto)
+        Cambiar("mala", "Maria2024", "Maria2024")
+        Assert.Contains("Usuario o contraseña incorrectos", N.Texto)
+        Cambiar("maria123", "Maria2024", "Maria2024")
+        Assert.Equal(302, N.Status)
+        Assert.EndsWith("/WFVacia.aspx", N.Location)
+        Dim Mensaje = ""
+        Assert.True(New cLogin(Com, Nothing).ValidarLogin_XDNI("1006", "Maria2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+    End Sub
+
+    <Fact>
+    Public Sub Defforgot_MailMalFormado_YMailConocidoVuelveALaEntradaConElMensaje()
+        Dim N = PasarPorLaEntrada()
+        N.Get("defforgot.aspx")
+        Assert.Contains("Introduzca su email", N.Texto)
+        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nuevo.apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
+        Assert.Contains("El eMail no tiene un formato válido", N.Texto)
+        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nadie@apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
+        Assert.Contains("No hay ningún usuario con ese eMail", N.Texto)
+        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nuevo@apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
+        Assert.Equal(302, N.Status)
+        Assert.EndsWith("/default.aspx", N.Location)
+        N.Get("WFInfo.aspx")
+        Assert.Contains("Se le ha enviado un correo con las instrucciones", N.Texto)
+    End Sub
+
+    <Fact>
+    Public Sub Complejidad_YReglasDeLaPasswordNueva()
+        Assert.Equal(cLogin.eComplejidadPassword.Ninguna, cLogin.NivelComplejidadPassword(""))
+        Assert.Equal(cLogin.eComplejidadPassword.Baja, cLogin.NivelComplejidadPassword("abcdefgh"))
+        Assert.Equal(cLogin.eComplejidadPassword.Media, cLogin.NivelComplejidadPassword("abcd1234"))
+        Assert.Equal(cLogin.eComplejidadPassword.Alta, cLogin.NivelComplejidadPassword("Abcd1234"))
+        Assert.Equal(cLogin.eComplejidadPassword.MuyAlta, cLogin.NivelComplejidadPassword("Abcd-1234"))
+        Dim Com = NuevoComunArea()
+        Dim Log As New cLogin(Com, Nothing)
+        Assert.Equal(8, Log.NewPassConfigInfo.NewPassword_LongitudMinima)
+        Assert.Equal(cLogin.eComplejidadPassword.Alta, Log.NewPassConfigInfo.NewPassword_NivelDeComplejidad)
+        Assert.Equal(50, Log.MaxCharLogin)
+        LoginTests.Fijar(Com, "LOGIN_NEWPASSWORD_NIVELDECOMPLEJIDAD", False)
+        Assert.Equal(cLogin.eComplejidadPassword.Ninguna, Log.NewPassConfigInfo.NewPassword_NivelDeComplejidad)
+    End Sub
+
+    <Fact>
+    Public Sub ValidarLoginNewPass_SinPasswordLaEstrena_ConPasswordPideLaActual()
+        Dim Com = NuevoComunArea()
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = true WHERE dni = 1004")
+        Dim Log As New cLogin(Com, Nothing) With {.ForzarCambioPassword = True}, Mensaje = ""
+        Assert.True(Log.ValidarLoginNewPass("1004", "", "Nuevo2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
+        Assert.False(Log.ForzarCambioPassword)
+        Assert.Equal(1004, Com.MiDNI)
+        Assert.False(Log.ValidarLoginNewPass("1004", "", "Otra2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
+        Assert.True(Log.ValidarLogin_XDNI("1004", "Nuevo2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+        Dim Us As New cUsuario(Com.BaseDatos)
+        Assert.True(Us.LoadXDNI("1004") AndAlso Not Us.CambiarPassword)
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = false WHERE dni = 1004")
+    End Sub
+
+End Class
