@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="WFEjemploControles.aspx.vb" Inherits="WFEjemploControles" %>
+<%@ Register Src="~/WUCCabeceraPrincipal3.ascx" TagPrefix="uc" TagName="WUCCabeceraPrincipal3" %>
 <%@ Register Src="~/WUCFirma.ascx" TagPrefix="uc" TagName="WUCFirma" %>
 <%@ Register Src="~/WUCResponder.ascx" TagPrefix="uc" TagName="WUCResponder" %>
 <%@ Register Src="~/WUCNuevaActividad.ascx" TagPrefix="uc" TagName="WUCNuevaActividad" %>
@@ -12,6 +13,7 @@
 </head>
 <body runat="server" class="body" id="Mybody">
     <form id="form1" runat="server">
+        <uc:WUCCabeceraPrincipal3 ID="BarraPrincipal" runat="server" />
         <input type="hidden" id="Hidden_IndicativoModal" runat="server" />
         <asp:Button ID="ButtonAbrirFirma" runat="server" Text="Firmar" />
         <asp:Button ID="ButtonAbrirRespuesta" runat="server" Text="Responder" />

@@ -2,13 +2,15 @@ Imports _Apunte
 
 ''' <summary>
 ''' Página de ejemplo que aloja los controles de usuario como lo haría una página de la aplicación:
-''' los diálogos de firma y de respuesta con los delegados de la página y la pila modal.
+''' la cabecera con el área común de la sesión y sus pestañas, y los diálogos de firma y de respuesta
+''' con los delegados de la página y la pila modal.
 ''' </summary>
 Partial Public Class WFEjemploControles
     Inherits System.Web.UI.Page
 
     Protected WithEvents Mybody As HtmlControls.HtmlGenericControl
     Protected WithEvents form1 As HtmlControls.HtmlForm
+    Protected WithEvents BarraPrincipal As WUCCabeceraPrincipal3
     Protected WithEvents Hidden_IndicativoModal As HtmlControls.HtmlInputHidden
     Protected WithEvents ButtonAbrirFirma As WebControls.Button
     Protected WithEvents ButtonAbrirRespuesta As WebControls.Button
@@ -23,6 +25,10 @@ Partial Public Class WFEjemploControles
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         cCom = PrepararPagina_(Me, PreferenciasDeUsuario, False, Nothing, False)
+        BarraPrincipal.InicializarCabecera(cCom, True)
+        BarraPrincipal.Aniadir_procesos_desde_Variables_De_Sesion_(Session)
+        BarraPrincipal.Aniadir_repositorios_desde_Variables_De_Sesion_(Session)
+        BarraPrincipal.PintarTabs_(False, String.Empty)
         WUCFirma1.Pag = Me
         WUCFirma1.TxtCabecera = cCom.GetWord("¬Firma")
         WUCFirma1.Metodo_Guardar = AddressOf FirmaCerrada

@@ -49,6 +49,7 @@ Namespace _Apunte
                 pElementos.Add(E, E.Id)
                 C.Siguiente()
             Loop
+            CargarBotones(S.Campo("id"))
             Return True
         End Function
 
@@ -89,7 +90,7 @@ Namespace _Apunte
         End Function
 
         Private Function CamposXTabla() As IEnumerable(Of IGrouping(Of String, cCatalogFormularioElementoDiseno))
-            Return pElementos.Cast(Of cCatalogFormularioElementoDiseno).GroupBy(Function(E) E.Tabla)
+            Return pElementos.Cast(Of cCatalogFormularioElementoDiseno).Where(Function(E) E.TipoElementoDiseno <> cCatalogFormularioElementoDiseno.eTipoElementoDiseno.Button).GroupBy(Function(E) E.Tabla)
         End Function
     End Class
 

@@ -9,6 +9,7 @@ Namespace _Apunte
             Texto
             Memo
             Fecha
+            Button
         End Enum
 
         Public ReadOnly Property Id As String
