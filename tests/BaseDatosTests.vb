@@ -27,7 +27,7 @@ Public Class BaseDatosTests
         S = New cSelect_(Bd, "DECLARE @CONTRATO AS INT; SET @CONTRATO=(SELECT TOP 1 CONTRATO FROM VIEW_MASTER WHERE ALIAS ='pepe'); SELECT ISNULL(dbo.PRER_ESEXTERNO(@CONTRATO),1);")
         Assert.Equal(1, CInt(S.Campo(0)))
         Dim Escalar As Object = Nothing
-        Assert.True(Bd.EjecutarEscalar("SELECT COUNT(*) FROM usuarios", Escalar, 10, False))
+        Assert.True(Bd.EjecutarEscalar("SELECT COUNT(*) FROM usuarios WHERE dni <= 1003", Escalar, 10, False))
         Assert.Equal(3, CInt(Escalar))
         Assert.False(Bd.EjecutarEscalar("SELECT * FROM tabla_que_no_existe", Escalar, 10, False))
     End Sub

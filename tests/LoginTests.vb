@@ -6,12 +6,6 @@ Imports _Comunes
 ''' <summary>J2-J9: the sign-in rules behind the licence check, in-process (Default.aspx stops at cCheckLc).</summary>
 Public Class LoginTests
 
-    ''' <summary>Mono's System.Web reads its configuration (HttpCookie does) from the application's folder.</summary>
-    Shared Sub New()
-        AppDomain.CurrentDomain.SetData(".appVPath", "/")
-        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
-    End Sub
-
     Friend Shared Sub Fijar(ByVal Com As cComunArea, ByVal Clave As String, ByVal Habilitado As Boolean, Optional ByVal Valor As String = "")
         Dim Items = Com.Configuracion.Items
         If Items.Contains(Clave) Then Items.Remove(Clave)
@@ -49,6 +43,9 @@ Public Class LoginTests
 
     <Fact>
     Public Sub RecordarCredenciales_CookiePWLCifradaYCaducable()
+        ' Mono's HttpCookie reads the web configuration of the application's folder.
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
         HttpContext.Current = New HttpContext(New HttpRequest("Default.aspx", "http://127.0.0.1/Default.aspx", ""), New HttpResponse(New IO.StringWriter))
         Try
             Assert.True(Double.TryParse("30", cUtilCookies.MinutosDeVida))
@@ -66,6 +63,8 @@ Public Class LoginTests
             Assert.Equal("", cUtilCookies.Leer("PWL3"))
         Finally
             HttpContext.Current = Nothing
+            AppDomain.CurrentDomain.SetData(".appPath", Nothing)
+            AppDomain.CurrentDomain.SetData(".appVPath", Nothing)
         End Try
     End Sub
 
@@ -85,13 +84,24 @@ Public Class LoginTests
         Assert.Contains("hashName:'txtCaptureCap'", Script)
     End Sub
 
+    ''' <summary>Runs the selector's grouping in a fresh application domain, whose configuration is Tests.dll.config.</summary>
+    Public Class Selector
+        Inherits MarshalByRefObject
+        Public Function Grupos() As String
+            Dim G = cUtilMisc.ConexionesAgrupadasALaBaseDeDatos()
+            Return String.Join(";", G.Keys.Cast(Of String).Select(Function(K) K & "=" & String.Join(",", CType(G(K), SortedList).Values.Cast(Of String))))
+        End Function
+    End Class
+
     <Fact>
     Public Sub SelectorDeBaseDeDatos_AgrupaLasConexionesPorServidor()
-        Dim Grupos = cUtilMisc.ConexionesAgrupadasALaBaseDeDatos()
-        Assert.Equal({"SRV1,1433", "ZZZ"}, Grupos.Keys.Cast(Of String))
-        Dim Srv1 = CType(Grupos("SRV1,1433"), SortedList)
-        Assert.Equal({"dos", "uno"}, Srv1.Keys.Cast(Of String))
-        Assert.Equal("uno (bd1)", Srv1("uno"))
+        Dim Dominio = AppDomain.CreateDomain("Selector", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Dim S = CType(Dominio.CreateInstanceAndUnwrap(GetType(Selector).Assembly.FullName, GetType(Selector).FullName), Selector)
+            Assert.Equal("SRV1,1433=dos (bd2),uno (bd1);ZZZ=tres (bd3)", S.Grupos())
+        Finally
+            AppDomain.Unload(Dominio)
+        End Try
     End Sub
 
     <Fact>
@@ -122,6 +132,12 @@ Public Class LoginTests
         Assert.Equal("ASPX_DEFALIAS", Com.EstablecerTipoVal())
         Fijar(Com, "ASPX_DEFALIAS", False)
         Assert.Equal("ASPX_DEFNVMODE", Com.EstablecerTipoVal())
+        ' Header alias and default user: the stored password of the user found is what validates.
+        Dim Us As New cUsuario(Com.BaseDatos), Mensaje = ""
+        Assert.True(Us.LoadXDNI(Com.Get_ConfigValue2("ASPX_DEFNVMODE")))
+        Assert.True(New cLogin(Com, Nothing).ValidarLogin_XDNI(Us.DNI, Us.Password, "PLANWEB", "", "", False, False, Mensaje, "ASPX_DEFNVMODE"))
+        Assert.True(Us.LoadXAlias("nuevo"))
+        Assert.False(New cLogin(Com, Nothing).ValidarLogin_XDNI(Us.DNI, Us.Password, "PLANWEB", "", "", True, False, Mensaje, "iv-user"))
         Fijar(Com, "ASPX_DISABLED", True)
         Assert.Equal("ASPX_DISABLED", Com.EstablecerTipoVal())
     End Sub
