@@ -34,9 +34,9 @@ $$ LANGUAGE plpgsql;
 INSERT INTO desarrolladores (usuario, password, nombre) VALUES ('dev', 'dev123', 'Desarrollador de pruebas');
 
 INSERT INTO usuarios (dni, alias, password, email, cambiarpassword) VALUES
-    (1004, 'nuevo', '', 'nuevo@apunte.local', false),
-    (1005, 'caducado', 'caducado123', 'caducado@apunte.local', true),
-    (1006, 'maria', 'maria123', 'maria@apunte.local', false);
+    (1104, 'nuevo', '', 'nuevo@apunte.local', false),
+    (1105, 'caducado', 'caducado123', 'caducado@apunte.local', true),
+    (1106, 'maria', 'maria123', 'maria@apunte.local', false);
 
 INSERT INTO sys_configuracionweb (clave, valor, habilitado, tipo, modificablexdni, descripcion) VALUES
     ('ASPX_DEFAULTNEW', '', true, 1, false, 'Cambio de contraseña (DefaultNew.aspx)'),

@@ -33,11 +33,11 @@ Public Class LoginTests
     <Fact>
     Public Sub UsuarioSinPassword_NoEntra_YCambioForzado()
         Dim Com = NuevoComunArea(), Log As New cLogin(Com, Nothing), Mensaje = ""
-        Assert.False(Validar(Com, Log, "1004", "", Mensaje))
+        Assert.False(Validar(Com, Log, "1104", "", Mensaje))
         Assert.True(Log.SinPassWord)
-        Assert.False(Validar(Com, Log, "1004", "", Mensaje, False))
+        Assert.False(Validar(Com, Log, "1104", "", Mensaje, False))
         Assert.False(Log.SinPassWord)
-        Assert.True(Validar(Com, Log, "1005", "caducado123", Mensaje))
+        Assert.True(Validar(Com, Log, "1105", "caducado123", Mensaje))
         Assert.True(Log.ForzarCambioPassword)
     End Sub
 

@@ -20,12 +20,12 @@ Public Class PasswordTests
     <Fact>
     Public Sub DefaultNew_CambiaLaPassword_YLaNuevaValida()
         Dim Com = NuevoComunArea()
-        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = 'maria123' WHERE dni = 1006")
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = 'maria123' WHERE dni = 1106")
         Dim N = PasarPorLaEntrada()
         N.Get("DefaultNew.aspx")
         Assert.Contains("La contraseña nueva debe tener al menos 8 caracteres", N.Texto)
         Dim Cambiar = Function(Vieja As String, Nueva As String, Confirmada As String) N.Post("DefaultNew.aspx", New Dictionary(Of String, String) From {
-            {"TextBoxUser", "1006"}, {"VTextBoxOldPass", Vieja}, {"VTextBoxPass", Nueva}, {"VTextBoxPassConfirm", Confirmada}, {"ButtonAceptarLogin", "Aceptar"}})
+            {"TextBoxUser", "1106"}, {"VTextBoxOldPass", Vieja}, {"VTextBoxPass", Nueva}, {"VTextBoxPassConfirm", Confirmada}, {"ButtonAceptarLogin", "Aceptar"}})
         Cambiar("maria123", "Ab1", "Ab1")
         Assert.Contains("La nueva contraseña es demasiado corta", N.Texto)
         Cambiar("maria123", "abcdefgh", "abcdefgh")
@@ -38,7 +38,7 @@ Public Class PasswordTests
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
         Dim Mensaje = ""
-        Assert.True(New cLogin(Com, Nothing).ValidarLogin_XDNI("1006", "Maria2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+        Assert.True(New cLogin(Com, Nothing).ValidarLogin_XDNI("1106", "Maria2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
     End Sub
 
     <Fact>
@@ -76,16 +76,16 @@ Public Class PasswordTests
     <Fact>
     Public Sub ValidarLoginNewPass_SinPasswordLaEstrena_ConPasswordPideLaActual()
         Dim Com = NuevoComunArea()
-        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = true WHERE dni = 1004")
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = true WHERE dni = 1104")
         Dim Log As New cLogin(Com, Nothing) With {.ForzarCambioPassword = True}, Mensaje = ""
-        Assert.True(Log.ValidarLoginNewPass("1004", "", "Nuevo2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
+        Assert.True(Log.ValidarLoginNewPass("1104", "", "Nuevo2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
         Assert.False(Log.ForzarCambioPassword)
-        Assert.Equal(1004, Com.MiDNI)
-        Assert.False(Log.ValidarLoginNewPass("1004", "", "Otra2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
-        Assert.True(Log.ValidarLogin_XDNI("1004", "Nuevo2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+        Assert.Equal(1104, Com.MiDNI)
+        Assert.False(Log.ValidarLoginNewPass("1104", "", "Otra2024", "PLANWEB", "", "", "ASPX_DEFAULT", Mensaje))
+        Assert.True(Log.ValidarLogin_XDNI("1104", "Nuevo2024", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
         Dim Us As New cUsuario(Com.BaseDatos)
-        Assert.True(Us.LoadXDNI("1004") AndAlso Not Us.CambiarPassword)
-        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = false WHERE dni = 1004")
+        Assert.True(Us.LoadXDNI("1104") AndAlso Not Us.CambiarPassword)
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = '', cambiarpassword = false WHERE dni = 1104")
     End Sub
 
 End Class
