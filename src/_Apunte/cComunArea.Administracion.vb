@@ -4,10 +4,10 @@ Namespace _Apunte
 
     Partial Public Class cComunArea
 
-        ''' <summary>Modo de desarrollo puesto por el usuario, con CONFIG_DESARROLLO.</summary>
+        ''' <summary>Modo de desarrollo puesto por un desarrollador identificado, con CONFIG_DESARROLLO.</summary>
         Public ReadOnly Property DesarrolloActivo As Boolean
             Get
-                Return ModoTrabajo = eModoTrabajoUsuario.Desarrollo AndAlso Habilitado("CONFIG_DESARROLLO")
+                Return MiDesarrollador IsNot Nothing AndAlso ModoTrabajo = eModoTrabajoUsuario.Desarrollo AndAlso Habilitado("CONFIG_DESARROLLO")
             End Get
         End Property
 
