@@ -3,12 +3,6 @@ Imports _Apunte
 ''' <summary>J24, J25: the SQL console (WFSelectorGeneral) and the configuration page (WFConfigVisib).</summary>
 Public Class AdministracionTests
 
-    Private Shared Function Entrar(ByVal UserAlias As String) As Navegador
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
-        Return N
-    End Function
-
     ''' <summary>The name of the submit button with that text on the last page.</summary>
     Private Shared Function Boton(ByVal N As Navegador, ByVal Texto As String) As String
         Return Regex.Match(N.Cuerpo, "<input type=""submit"" name=""([^""]+)"" value=""" & Texto & """").Groups(1).Value
@@ -34,7 +28,7 @@ Public Class AdministracionTests
 
     <Fact>
     Public Sub WFSelectorGeneral_TrasCuatroClicsEjecutaConsultasConfirmaCambiosYExporta()
-        Dim N = Entrar("admin")
+        Dim N = Navegador.Entrar("admin")
         N.Get("WFSelectorGeneral.aspx")
         For i = 1 To 5
             Assert.DoesNotContain("txtSqlTextArea", N.Cuerpo)
@@ -66,7 +60,7 @@ Public Class AdministracionTests
 
     <Fact>
     Public Sub WFSelectorGeneral_SinSuperadministrador_NoSeDesbloquea()
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         N.Get("WFSelectorGeneral.aspx")
         For i = 1 To 5
             N.Post("WFSelectorGeneral.aspx", New Dictionary(Of String, String) From {{"ButtonRet", "Volver"}})
@@ -78,7 +72,7 @@ Public Class AdministracionTests
 
     <Fact>
     Public Sub WFConfigVisib_GuardaElementoYOpcionAniadida()
-        Dim N = Entrar("admin")
+        Dim N = Navegador.Entrar("admin")
         N.Get("WFConfigVisib.aspx")
         N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {
                {"TXT__CONFIG_FIRMA_CORREO", "Un saludo"}, {"CHK__CONFIG_FIRMA_CORREO", "on"},
@@ -102,7 +96,7 @@ Public Class AdministracionTests
 
     <Fact>
     Public Sub WFConfigVisib_PaginaPropia_SoloLoModificable()
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         N.Get("WFConfigVisib.aspx")
         Assert.Equal(302, N.Status)
         N.Get("WFConfigVisib.aspx?usr=1002")

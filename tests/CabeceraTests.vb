@@ -9,8 +9,7 @@ Public Class CabeceraTests
 
     <Fact>
     Public Sub Cabecera_PestaniasUsuarioDesconectarYLanzadores()
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx", New Dictionary(Of String, String) From {{"iv-user", "pepe"}})
+        Dim N = Navegador.Entrar("pepe")
         N.Get("WFEjemploControles.aspx")
         Assert.Equal(200, N.Status)
         Dim Menu = Regex.Match(N.Texto, "id=""BarraPrincipal_bloque_menuPrincipal"">(.*?)</div>", RegexOptions.Singleline).Groups(1).Value

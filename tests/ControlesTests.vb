@@ -4,8 +4,7 @@ Imports _Comunes
 Public Class ControlesTests
 
     Private Shared Function Abrir() As Navegador
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx", New Dictionary(Of String, String) From {{"iv-user", "pepe"}})
+        Dim N = Navegador.Entrar("pepe")
         N.Get("WFEjemploControles.aspx")
         Assert.Equal(200, N.Status)
         Return N

@@ -3,19 +3,13 @@ Imports _Apunte
 ''' <summary>J27, J28: WFFormulario, WFBusquedaForm and the results list; rules of the searches.</summary>
 Public Class FormulariosTests
 
-    Private Shared Function Entrar() As Navegador
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", "admin"}})
-        Return N
-    End Function
-
     Private Shared Function Boton(ByVal Id As String) As Dictionary(Of String, String)
         Return New Dictionary(Of String, String) From {{Id & ".x", "1"}, {Id & ".y", "1"}}
     End Function
 
     <Fact>
     Public Sub WFFormulario_MuestraGuardaYCierra()
-        Dim N = Entrar()
+        Dim N = Navegador.Entrar("admin")
         Dim Url = "WFFormulario.aspx?form=Actividad&id=104&cab=1"
         N.Get(Url)
         Assert.Contains("value=""Reunión de equipo"" name=""Campo1""", N.Texto)
@@ -35,7 +29,7 @@ Public Class FormulariosTests
 
     <Fact>
     Public Sub WFBusquedaForm_BuscaListaYLimpia()
-        Dim N = Entrar()
+        Dim N = Navegador.Entrar("admin")
         N.Get("WFBusquedaForm.aspx")
         Assert.Contains("Por asunto y estado", N.Cuerpo)
         N.Post("WFBusquedaForm.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", "BusquedaLB1"}})

@@ -26,6 +26,13 @@ Public Class Navegador
         End Get
     End Property
 
+    ''' <summary>A new browser signed in as the user with this alias through DefWSControl.aspx.</summary>
+    Public Shared Function Entrar(ByVal UserAlias As String) As Navegador
+        Dim N As New Navegador
+        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
+        Return N
+    End Function
+
     Public Function [Get](ByVal Ruta As String, Optional ByVal Extra As Dictionary(Of String, String) = Nothing) As String
         Return Pedir("GET", Ruta, Nothing, Extra)
     End Function

@@ -3,15 +3,9 @@ Public Class SesionTests
 
     Private Shared ReadOnly Ingles As New Dictionary(Of String, String) From {{"Accept-Language", "en-US"}}
 
-    Private Shared Function Entrar(ByVal UserAlias As String) As Navegador
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
-        Return N
-    End Function
-
     <Fact>
     Public Sub DefWSControl_EntraPorAliasYDevuelveElToken()
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         Assert.Equal(200, N.Status)
         Assert.Matches("id=""MiRespuesta"">OK<", N.Cuerpo)
         Assert.Matches("^[0-9a-f]{32}$", N.Cabeceras("defwscontrol_value1"))
@@ -19,7 +13,7 @@ Public Class SesionTests
 
     <Fact>
     Public Sub DefWSControl_AliasDesconocido_RespondeError()
-        Dim N = Entrar("nadie")
+        Dim N = Navegador.Entrar("nadie")
         Assert.Equal(200, N.Status)
         Assert.Matches("id=""MiRespuesta"">ERROR<", N.Cuerpo)
         Assert.Null(N.Cabeceras("defwscontrol_value1"))
@@ -39,7 +33,7 @@ Public Class SesionTests
 
     <Fact>
     Public Sub WFInfo_MensajesCodificados()
-        Dim N = Entrar("john")
+        Dim N = Navegador.Entrar("john")
         N.Get("WFInfo.aspx?msj=msj0002")
         Assert.Contains("The search returned no results", N.Cuerpo)
         Dim Anonimo As New Navegador
@@ -51,11 +45,11 @@ Public Class SesionTests
 
     <Fact>
     Public Sub WFErr_SoloParaSuperadministrador_YBuscaEnElLog()
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         N.Get("WFErr.aspx")
         Assert.Equal(302, N.Status)
         Assert.Contains("WFRepositorioForm.aspx", N.Location)
-        Dim Admin = Entrar("admin")
+        Dim Admin = Navegador.Entrar("admin")
         Admin.Get("WFErr.aspx")
         Assert.Equal(200, Admin.Status)
         Assert.Contains("WFErr_txtsearch", Admin.Cuerpo)
@@ -68,7 +62,7 @@ Public Class SesionTests
 
     <Fact>
     Public Sub WFDebug_FueraDeModoDebug_NoSeMuestra()
-        Dim N = Entrar("admin")
+        Dim N = Navegador.Entrar("admin")
         N.Get("WFDebug.aspx")
         Assert.Equal(302, N.Status)
         Assert.Contains("WFRepositorioForm.aspx", N.Location)
@@ -76,7 +70,7 @@ Public Class SesionTests
 
     <Fact>
     Public Sub WFAbandon_CierraLaSesion()
-        Dim N = Entrar("admin")
+        Dim N = Navegador.Entrar("admin")
         N.Get("WFAbandon.aspx")
         Assert.Contains("window.close(); location.href=&#39;./WFInfo.aspx?msj=msj0005&#39;", N.Cuerpo)
         N.Get("WFErr.aspx")

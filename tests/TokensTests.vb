@@ -5,15 +5,9 @@ Public Class TokensTests
 
     Private Shared ReadOnly Ingles As New Dictionary(Of String, String) From {{"Accept-Language", "en-US"}}
 
-    Private Shared Function Entrar(ByVal UserAlias As String) As Navegador
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", UserAlias}})
-        Return N
-    End Function
-
     <Fact>
     Public Sub Deftk_TokenNormal_EntraYVaASuAccion_UnaSolaVez()
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         N.Get("deftk.aspx?tk=tk-normal")
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
@@ -28,7 +22,7 @@ Public Class TokensTests
     Public Sub Deftk_SsoBakupYOtroContrato_VanAlLogin_DesconocidoSeRechaza()
         Assert.EndsWith("/Default.aspx?tk=tk-sso", LocationDe("deftk.aspx?tk=tk-sso"))
         Assert.EndsWith("/Default.aspx?tk=tk-bakup", LocationDe("deftk.aspx?tk=tk-bakup"))
-        Dim N = Entrar("pepe")
+        Dim N = Navegador.Entrar("pepe")
         N.Get("deftk.aspx?tk=tk-otro-contrato")
         Assert.EndsWith("/Default.aspx?tk=tk-otro-contrato", N.Location)
         Dim Anonimo As New Navegador

@@ -8,8 +8,7 @@ Public Class UtilidadesTests
 
     <Fact>
     Public Sub QueryString2Url_RedirigeALaUrlDeLaCadena()
-        Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", "pepe"}})
+        Dim N = Navegador.Entrar("pepe")
         N.Get("QueryString2Url.aspx?inicio=1")
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)

@@ -32,10 +32,22 @@ Namespace _Apunte
             Me.Descripcion = Descripcion
         End Sub
 
-        ''' <summary>XDNI de una fila: vacío para la aplicación (dni 0).</summary>
-        Friend Shared Function Propietario(ByVal Dni As Object) As String
-            Return If(CInt(Dni) = 0, String.Empty, Dni.ToString)
-        End Function
+        ''' <summary>
+        ''' Llena la colección, por clave, con las filas de la consulta de la aplicación (dni 0, XDNI vacío) y
+        ''' las del DNI, que prevalecen sobre ellas.
+        ''' </summary>
+        Friend Shared Sub CargarPorClave(ByVal Coleccion As Collection, ByVal BaseDatos As cbasedatos, ByVal Consulta As String, ByVal DNI As String)
+            Coleccion.Clear()
+            Dim S As New cSelect_(BaseDatos, Consulta & " WHERE dni = 0 OR dni = @dni ORDER BY clave, dni", "@dni", CInt(Val(DNI)))
+            Do Until S.EOF
+                Dim Clave = CStr(S.Campo("clave"))
+                Dim Propietario = CInt(S.Campo("dni"))
+                If Coleccion.Contains(Clave) Then Coleccion.Remove(Clave)
+                Coleccion.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("habilitado")), CStr(S.Campo("valor")), If(Propietario = 0, String.Empty, Propietario.ToString),
+                                               CType(CInt(S.Campo("tipo")), eTipo), CBool(S.Campo("modificablexdni")), CStr(S.Campo("descripcion"))), Clave)
+                S.Siguiente()
+            Loop
+        End Sub
     End Class
 
     ''' <summary>
@@ -56,15 +68,7 @@ Namespace _Apunte
         End Function
 
         Public Function LoadXDNI(ByVal DNI As String) As Boolean
-            Items.Clear()
-            Dim S As New cSelect_(pCom.BaseDatos, "SELECT id, clave, habilitado, valor, dni, tipo, modificablexdni, descripcion FROM sys_configuracionweb WHERE dni = 0 OR dni = @dni ORDER BY clave, dni", "@dni", CInt(Val(DNI)))
-            Do Until S.EOF
-                Dim Clave = CStr(S.Campo("clave"))
-                If Items.Contains(Clave) Then Items.Remove(Clave)
-                Items.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("habilitado")), CStr(S.Campo("valor")), cItemConfWeb.Propietario(S.Campo("dni")),
-                                           CType(CInt(S.Campo("tipo")), cItemConfWeb.eTipo), CBool(S.Campo("modificablexdni")), CStr(S.Campo("descripcion"))), Clave)
-                S.Siguiente()
-            Loop
+            cItemConfWeb.CargarPorClave(Items, pCom.BaseDatos, "SELECT id, clave, habilitado, valor, dni, tipo, modificablexdni, descripcion FROM sys_configuracionweb", DNI)
             Return True
         End Function
 
@@ -103,15 +107,7 @@ Namespace _Apunte
         End Function
 
         Public Function LoadXDNI(ByVal DNI As String) As Boolean
-            Visibilidades.Clear()
-            Dim S As New cSelect_(pCom.BaseDatos, "SELECT id, clave, visible, dni, descripcion FROM sys_visibilidadesweb WHERE dni = 0 OR dni = @dni ORDER BY clave, dni", "@dni", CInt(Val(DNI)))
-            Do Until S.EOF
-                Dim Clave = CStr(S.Campo("clave"))
-                If Visibilidades.Contains(Clave) Then Visibilidades.Remove(Clave)
-                Visibilidades.Add(New cItemConfWeb(S.Campo("id").ToString, Clave, CBool(S.Campo("visible")), String.Empty, cItemConfWeb.Propietario(S.Campo("dni")),
-                                                   cItemConfWeb.eTipo.Simple_Texto_but_checkbox, True, CStr(S.Campo("descripcion"))), Clave)
-                S.Siguiente()
-            Loop
+            cItemConfWeb.CargarPorClave(Visibilidades, pCom.BaseDatos, "SELECT id, clave, visible AS habilitado, '' AS valor, dni, 1 AS tipo, true AS modificablexdni, descripcion FROM sys_visibilidadesweb", DNI)
             Return True
         End Function
 
