@@ -15,4 +15,6 @@ mkdir -p src/Js/jquery src/Js/twbs/bootstrap-3.3.5 src/Js/moment
 cp node_modules/jquery/dist/jquery.min.js src/Js/jquery/jquery-1.12.3.min.js
 cp -r node_modules/bootstrap/dist src/Js/twbs/bootstrap-3.3.5/
 cp node_modules/moment/moment.js src/Js/moment/moment.js
+mkdir -p src/JsLibs/realPerson
+cp stubs/realPerson/* src/JsLibs/realPerson/
 echo "Setup done."

@@ -70,7 +70,7 @@ Public Class LoginTests
 
     <Fact>
     Public Sub Captcha_ComparaLaRespuestaConElHashDelNavegador()
-        ' Hashes computed by JsLibs/realPerson/jquery.realperson.js for "ABCDE" and "ZZZZZ" with the salt 123456.
+        ' Hashes computed by stubs/realPerson/jquery.realperson.js for "ABCDE" and "ZZZZZ" with the salt 123456.
         Dim Cap As New ASP8.cCaptcha("123456", 5, "alphabetic")
         Cap.HashValue = "1176511113"
         Assert.True(Cap.ValidarCaptcha("abcde"))

@@ -1,4 +1,4 @@
-/* Stand-in (stubs, see README) for the jQuery "realPerson" captcha plugin, written from its caller
+/* Stand-in (stubs/realPerson, copied to src/JsLibs/realPerson by setup.sh; see README) for the jQuery "realPerson" captcha plugin, written from its caller
    (ASP8.cCaptcha.GetScript): shows a random challenge of `length` characters from `chars` above
    the text box, a link (`regenerate`) for another one, and keeps in the hidden field `hashName`
    the hash of the challenge followed by $.salt, which the server compares with the hash of the

@@ -1,2 +1,0 @@
-/* Stand-in (stubs, see README) for the base file of the jQuery "realPerson" captcha plugin that
-   Default.aspx loads before jquery.realperson.js. The stand-in plugin needs no base: empty. */
