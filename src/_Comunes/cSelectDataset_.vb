@@ -11,17 +11,8 @@ Namespace _Comunes
         Public ReadOnly Property Dataset As New DataSet
 
         Public Sub OpenDataset(ByVal BaseDatos As cbasedatos, ByVal Sql As String, ByVal TimeOut As Integer)
-            Using Cmd = BaseDatos.Comando(Sql, TimeOut, Nothing)
-                Cmd.Transaction = Cmd.Connection.BeginTransaction()
-                Try
-                    Using Adaptador As New SqlDataAdapter(Cmd)
-                        Adaptador.Fill(Dataset)
-                    End Using
-                    If ForzarRollback Then Cmd.Transaction.Rollback() Else Cmd.Transaction.Commit()
-                Catch
-                    Cmd.Transaction.Rollback()
-                    Throw
-                End Try
+            Using Cmd = BaseDatos.Comando(Sql, TimeOut, Nothing), Adaptador As New SqlDataAdapter(Cmd)
+                cbasedatos.EnTransaccion(Cmd, ForzarRollback, Function() Adaptador.Fill(Dataset))
             End Using
         End Sub
 

@@ -78,26 +78,26 @@ Namespace _Comunes
         ''' <summary>Ejecuta la orden en una transacción; con ForzarRollback la deshace tras contar las filas.</summary>
         Public Function EjecutarComando(ByVal Sql As String, ByVal TimeOut As Integer, ByVal ForzarRollback As Boolean) As Integer
             Using Cmd = Comando(Sql, TimeOut, Nothing)
-                Cmd.Transaction = pConexion.BeginTransaction()
-                Try
-                    EjecutarComando = Cmd.ExecuteNonQuery()
-                    If ForzarRollback Then Cmd.Transaction.Rollback() Else Cmd.Transaction.Commit()
-                Catch
-                    Cmd.Transaction.Rollback()
-                    Throw
-                End Try
+                Return EnTransaccion(Cmd, ForzarRollback, Function() Cmd.ExecuteNonQuery())
             End Using
+        End Function
+
+        ''' <summary>Ejecuta la acción en una transacción del comando, que se deshace si falla o con ForzarRollback.</summary>
+        Friend Shared Function EnTransaccion(Of T)(ByVal Cmd As SqlCommand, ByVal ForzarRollback As Boolean, ByVal Accion As Func(Of T)) As T
+            Cmd.Transaction = Cmd.Connection.BeginTransaction()
+            Try
+                EnTransaccion = Accion()
+                If ForzarRollback Then Cmd.Transaction.Rollback() Else Cmd.Transaction.Commit()
+            Catch
+                Cmd.Transaction.Rollback()
+                Throw
+            End Try
         End Function
 
         Public Function EjecutarEscalar(ByVal Sql As String, ByRef Resultado As Object, ByVal TimeOut As Integer, ByVal ForzarRollback As Boolean) As Boolean
             Try
                 Using Cmd = Comando(Sql, TimeOut, Nothing)
-                    Cmd.Transaction = pConexion.BeginTransaction()
-                    Try
-                        Resultado = Cmd.ExecuteScalar()
-                    Finally
-                        If ForzarRollback Then Cmd.Transaction.Rollback() Else Cmd.Transaction.Commit()
-                    End Try
+                    Resultado = EnTransaccion(Cmd, ForzarRollback, Function() Cmd.ExecuteScalar())
                 End Using
                 Return True
             Catch ex As Exception
