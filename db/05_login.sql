@@ -15,17 +15,33 @@ CREATE TABLE desarrolladores (
     nombre varchar(200) NOT NULL DEFAULT ''
 );
 
--- PLAN_PC_REESTABLECERPASSWORD: el usuario del e-mail tendrá que cambiar la contraseña al entrar.
+-- Correo saliente: sustituye al envío de correo de la base de datos, que aquí no tiene servidor de
+-- correo; cada fila es un correo que se habría enviado.
+CREATE TABLE correo_saliente (
+    id serial PRIMARY KEY,
+    fecha timestamp NOT NULL DEFAULT LOCALTIMESTAMP,
+    para varchar(200) NOT NULL,
+    asunto varchar(200) NOT NULL,
+    texto text NOT NULL
+);
+
+-- PLAN_PC_REESTABLECERPASSWORD: el usuario del e-mail, alias o DNI recibe por correo una contraseña
+-- temporal, que tendrá que cambiar al entrar.
 -- Devuelve (error, mensaje): error true si no se ha podido.
 CREATE FUNCTION plan_pc_reestablecerpassword(pemail text) RETURNS TABLE (error boolean, mensaje text) AS $$
 DECLARE
-    n integer;
+    pdni integer;
+    pcorreo text;
+    ptemporal text := substr(md5(random()::text), 1, 10);
 BEGIN
-    UPDATE usuarios SET cambiarpassword = true WHERE lower(email) = lower(trim(pemail));
-    GET DIAGNOSTICS n = ROW_COUNT;
-    IF n = 0 THEN
+    SELECT dni, email INTO pdni, pcorreo FROM usuarios
+        WHERE lower(email) = lower(trim(pemail)) OR lower(alias) = lower(trim(pemail)) OR dni::text = trim(pemail);
+    IF NOT FOUND THEN
         RETURN QUERY SELECT true, '¬No hay ningún usuario con ese eMail'::text;
     ELSE
+        UPDATE usuarios SET password = ptemporal, cambiarpassword = true WHERE dni = pdni;
+        INSERT INTO correo_saliente (para, asunto, texto) VALUES (pcorreo, 'Contraseña temporal',
+            'Su contraseña temporal es ' || ptemporal || '. Al entrar se le pedirá que la cambie.');
         RETURN QUERY SELECT false, '¬Se le ha enviado un correo con las instrucciones para reestablecer la contraseña'::text;
     END IF;
 END;

@@ -37,7 +37,7 @@
                 <ul id="Aditional_Links" runat="server" class="PWLinks"></ul>
             </div>
             <div id="PWDefault_system_message" runat="server">
-                <div id="PWDefault_DivMensajeError" runat="server" class="PWMensajeError"></div>
+                <div id="PWDefault_DivMensajeError" runat="server" class="PWMensajeError" EnableViewState="false"></div>
             </div>
             <asp:HiddenField ID="HTextBoxOldPass" runat="server" />
             <asp:HiddenField ID="HTextBoxPass" runat="server" />

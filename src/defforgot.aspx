@@ -24,7 +24,7 @@
                 <asp:Button ID="ButtonAceptarLogin" runat="server" CssClass=" btn btn-default PWButton " />
             </div>
             <div id="PWDefault_system_message" runat="server">
-                <div id="PWDefault_DivMensajeError" runat="server" class="PWMensajeError"></div>
+                <div id="PWDefault_DivMensajeError" runat="server" class="PWMensajeError" EnableViewState="false"></div>
             </div>
         </form>
         <div id="DivLogueado" runat="server" style="display: none;"></div>

@@ -34,6 +34,11 @@ Public Class PasswordTests
         Assert.Contains("La confirmación de la password no coincide", N.Texto)
         Cambiar("mala", "Maria2024", "Maria2024")
         Assert.Contains("Usuario o contraseña incorrectos", N.Texto)
+        Cambiar("maria123", "", "")
+        Assert.Contains("Debe de indicar la nueva contraseña", N.Texto)
+        N.Post("DefaultNew.aspx", New Dictionary(Of String, String) From {{"TextBoxUser", New String("1"c, 51)}, {"ButtonAceptarLogin", "Aceptar"}})
+        Assert.Contains("Error de formato", N.Texto)
+        Assert.DoesNotContain("Debe de indicar la nueva contraseña", N.Texto)
         Cambiar("maria123", "Maria2024", "Maria2024")
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
@@ -42,19 +47,45 @@ Public Class PasswordTests
     End Sub
 
     <Fact>
-    Public Sub Defforgot_MailMalFormado_YMailConocidoVuelveALaEntradaConElMensaje()
-        Dim N = PasarPorLaEntrada()
-        N.Get("defforgot.aspx")
-        Assert.Contains("Introduzca su email", N.Texto)
-        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nuevo.apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
-        Assert.Contains("El eMail no tiene un formato válido", N.Texto)
-        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nadie@apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
-        Assert.Contains("No hay ningún usuario con ese eMail", N.Texto)
-        N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", "nuevo@apunte.local"}, {"ButtonAceptarLogin", "Aceptar"}})
-        Assert.Equal(302, N.Status)
-        Assert.EndsWith("/default.aspx", N.Location)
-        N.Get("WFInfo.aspx")
-        Assert.Contains("Se le ha enviado un correo con las instrucciones", N.Texto)
+    Public Sub Defforgot_MandaUnaPasswordTemporal_PorMailAliasODni_QueHayQueCambiar()
+        Dim Com = NuevoComunArea(), Bd = Com.BaseDatos, Mensaje = ""
+        Dim Otros = Function(Dni As Integer) New _Comunes.cSelect_(Bd, "SELECT string_agg(dni || password || cambiarpassword, ',' ORDER BY dni) FROM usuarios WHERE dni <> @dni", "@dni", Dni).Campo(0)
+        Dim Pedir = Function(N As Navegador, Dato As String) N.Post("defforgot.aspx", New Dictionary(Of String, String) From {{"TextBoxEmail", Dato}, {"ButtonAceptarLogin", "Aceptar"}})
+        Dim Olvidar = Function(Dato As String, Modo As String, Dni As Integer, Para As String) As String
+                          Bd.Ejecutar("UPDATE sys_configuracionweb SET valor = @valor WHERE clave = 'ASPX_RESTABLECERPASSWORD'", "@valor", "PLAN_PC_REESTABLECERPASSWORD|" & Modo)
+                          Bd.Ejecutar("DELETE FROM correo_saliente")
+                          Dim Antes = Otros(Dni), N = PasarPorLaEntrada()
+                          N.Get("defforgot.aspx")
+                          Pedir(N, "nadie@apunte.local")
+                          Assert.Contains("No hay ningún usuario con ese eMail", N.Texto)
+                          Pedir(N, Dato)
+                          Assert.EndsWith("/default.aspx", N.Location)
+                          Assert.Equal(Antes, Otros(Dni))
+                          Dim Correo As New _Comunes.cSelect_(Bd, "SELECT para, texto, count(*) OVER () FROM correo_saliente")
+                          Assert.Equal(Para & "|1", Correo.Campo(0) & "|" & Correo.Campo(2))
+                          Dim Temporal = Regex.Match(CStr(Correo.Campo(1)), "temporal es (\w+)").Groups(1).Value
+                          Dim Log As New cLogin(Com, Nothing)
+                          Assert.True(Log.ValidarLogin_XDNI(Dni, Temporal, "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT") AndAlso Log.ForzarCambioPassword)
+                          N.Get("WFInfo.aspx")
+                          Assert.Contains("Se le ha enviado un correo con las instrucciones", N.Texto)
+                          Return Temporal
+                      End Function
+        Dim M = PasarPorLaEntrada()
+        M.Get("defforgot.aspx")
+        Assert.Contains("Introduzca su email", M.Texto)
+        Pedir(M, "maria.apunte.local")
+        Assert.Contains("El eMail no tiene un formato válido", M.Texto)
+        Dim Vieja = Olvidar("maria@apunte.local", "mail", 1106, "maria@apunte.local")
+        Dim N2 = PasarPorLaEntrada()
+        N2.Get("DefaultNew.aspx")
+        N2.Post("DefaultNew.aspx", New Dictionary(Of String, String) From {
+            {"TextBoxUser", "1106"}, {"VTextBoxOldPass", Vieja}, {"VTextBoxPass", "Maria2024"}, {"VTextBoxPassConfirm", "Maria2024"}, {"ButtonAceptarLogin", "Aceptar"}})
+        Assert.EndsWith("/WFVacia.aspx", N2.Location)
+        Assert.False(New cLogin(Com, Nothing).ValidarLogin_XDNI("1106", Vieja, "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+        Olvidar("maria", "user", 1106, "maria@apunte.local")
+        Olvidar("1105", "user", 1105, "caducado@apunte.local")
+        Bd.Ejecutar("UPDATE sys_configuracionweb SET valor = 'PLAN_PC_REESTABLECERPASSWORD|mail' WHERE clave = 'ASPX_RESTABLECERPASSWORD'")
+        Bd.Ejecutar("UPDATE usuarios SET password = alias || '123', cambiarpassword = (dni = 1105) WHERE dni IN (1105, 1106)")
     End Sub
 
     <Fact>
