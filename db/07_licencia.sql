@@ -33,3 +33,11 @@ CREATE TABLE procesos_fases (
 
 INSERT INTO sys_configuracionweb (clave, valor, habilitado, tipo, modificablexdni, descripcion) VALUES
     ('ASPX_WFLICENCIA', '', true, 1, false, 'Página de licencias (WFLicencia.aspx)');
+
+INSERT INTO sys_idioma (textoes, textoen) VALUES
+    ('No hay licencia', 'There is no licence'),
+    ('El fichero de licencia no tiene un formato válido', 'The licence file is not in a valid format'),
+    ('La licencia no ha podido validarse: la firma no es del fabricante', 'The licence could not be validated: the signature is not from the maker'),
+    ('La licencia ha caducado', 'The licence has expired'),
+    ('Se han sobrepasado los límites de la licencia', 'The licence limits have been exceeded')
+ON CONFLICT DO NOTHING;

@@ -442,12 +442,12 @@ Partial Public Class _Default
                 Exit Sub
             Else
                 Dim base64DecodedBytes As Byte() = System.Convert.FromBase64String(HTextBoxPass.Value)
-                TextBoxPass = System.Text.Encoding.UTF8.GetString(base64DecodedBytes)
+                TextBoxPass = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(base64DecodedBytes)
                 HTextBoxPass.Value = String.Empty
 
                 If Not (TextBoxUser.Length > 0 And HTextBoxUser.Value = String.Empty) Then
                     Dim base64DecodedUserBytes As Byte() = System.Convert.FromBase64String(HTextBoxUser.Value)
-                    TextBoxUser = System.Text.Encoding.UTF8.GetString(base64DecodedUserBytes)
+                    TextBoxUser = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(base64DecodedUserBytes)
                 End If
             End If
         End If

@@ -281,17 +281,17 @@ Partial Public Class DefaultNew
             ' trimmed, unlike the text box values above. An empty hidden field decodes to an empty
             ' string, which the checks below reject.
             ByteDesencriptado = Convert.FromBase64String(HTextBoxOldPass.Value)
-            oldpass = System.Text.Encoding.UTF8.GetString(ByteDesencriptado)
+            oldpass = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(ByteDesencriptado)
             ' Each hidden field is cleared after it is read, so the decoded value is not written
             ' back into the rendered page.
             HTextBoxOldPass.Value = String.Empty
 
             ByteDesencriptado = Convert.FromBase64String(HTextBoxPass.Value)
-            newpass = System.Text.Encoding.UTF8.GetString(ByteDesencriptado)
+            newpass = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(ByteDesencriptado)
             HTextBoxPass.Value = String.Empty
 
             ByteDesencriptado = Convert.FromBase64String(HTextBoxPassConfirm.Value)
-            confirmpassword = System.Text.Encoding.UTF8.GetString(ByteDesencriptado)
+            confirmpassword = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(ByteDesencriptado)
             HTextBoxPassConfirm.Value = String.Empty
         End If
         '..F20170927 

@@ -69,7 +69,7 @@ Public Class DirectorioTests
             Assert.True(Modo.Value.InicializarParametros(Com.Get_ConfigValue2(Modo.Key), M), Modo.Key & M)
             Assert.True(Modo.Value.ValidarUsuario("pepe", "ldappepe", M, MU, MT), Modo.Key & MT)
             Assert.False(Modo.Value.ValidarUsuario("pepe", "pepe123", M, MU, MT), Modo.Key)
-            Assert.Equal("¬Usuario o contraseña incorrectos", MU)
+            Assert.Equal("Usuario o contraseña incorrectos", MU)
             Assert.False(Modo.Value.ValidarUsuario("nadie", "ldappepe", M, MU, MT), Modo.Key)
             Assert.False(Modo.Value.ValidarUsuario("*", "ldappepe", M, MU, MT), Modo.Key)
         Next
@@ -98,6 +98,7 @@ Public Class DirectorioTests
         Assert.True(New SaludMadridLDAP.SaludMadridLDAP().InicializarParametros(Config, M))
         Assert.True(SaludMadridLDAP.SaludMadridLDAP.stValidarUsuario(Config, "admin", "ldapadmin", M, MT), MT)
         Assert.False(SaludMadridLDAP.SaludMadridLDAP.stValidarUsuario(Config, "admin", "admin123", M, MT))
+        Assert.Equal("Usuario o contraseña incorrectos", M)
     End Sub
 
     <Fact>
@@ -192,8 +193,9 @@ Public Class DirectorioTests
 
     <Fact>
     Public Sub REE_ExternosDelGrupoYRegistroDeAcceso()
-        Dim Com = ComCon("ASPX_DEFSYSPROCESSREE")
+        Dim Com = ComCon("ASPX_DEFSYSPROCESSREE", "ASPX_DEFLDAP2")
         Dim M As String = ""
+        Assert.Equal("ASPX_DEFSYSPROCESSREE", Com.EstablecerTipoVal())
         Assert.True(New cREELoginExt(Com).Validar("pepe", "ldappepe", M), M)
         Assert.False(New cREELoginExt(Com).Validar("john", "ldapjohn", M))
         Assert.False(New cREELoginExt(Com).Validar("pepe", "x", M))

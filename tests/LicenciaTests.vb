@@ -155,7 +155,8 @@ Public Class LicenciaTests
             Com.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET habilitado = false WHERE clave = 'ASPX_WFLICENCIA'")
             C = Entrar(NuevoComunArea())
             Assert.EndsWith("/WFInfo.aspx", C.Response.RedirectLocation)
-            Assert.Equal("No hay licencia", C.Session("UltimoMensaje"))
+            Assert.Equal("¬No hay licencia", C.Session("UltimoMensaje"))
+            Assert.True(Com.MiIdioma.TieneTextoIdioma(C.Session("UltimoMensaje")))
         Finally
             Com.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET habilitado = true WHERE clave = 'ASPX_WFLICENCIA'")
         End Try

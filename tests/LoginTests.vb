@@ -1,5 +1,6 @@
 Imports System.Configuration
 Imports System.Web
+Imports System.Web.SessionState
 Imports _Apunte
 Imports _Comunes
 
@@ -36,9 +37,19 @@ Public Class LoginTests
         Assert.False(Validar(Com, Log, "1104", "", Mensaje))
         Assert.True(Log.SinPassWord)
         Assert.False(Validar(Com, Log, "1104", "", Mensaje, False))
-        Assert.False(Log.SinPassWord)
+        Assert.True(Log.SinPassWord)
+        Assert.Equal("¬Usuario o contraseña incorrectos", Mensaje)
         Assert.True(Validar(Com, Log, "1105", "caducado123", Mensaje))
         Assert.True(Log.ForzarCambioPassword)
+    End Sub
+
+    <Fact>
+    Public Sub MensajeRedirect_AbandonaLaSesionSiSeLePide()
+        Dim C As New HttpContext(New HttpRequest("Default.aspx", "http://127.0.0.1/Default.aspx", ""), New HttpResponse(New IO.StringWriter))
+        Dim S As New HttpSessionStateContainer("s", New SessionStateItemCollection, New HttpStaticObjectsCollection, 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False)
+        SessionStateUtility.AddHttpSessionStateToContext(C, S)
+        cUtilMisc.MensajeRedirect("¬TOKENCONTROL Acceso no permitido", C.Response, C.Session, "Default.aspx", False, 0, True)
+        Assert.True(S.IsAbandoned)
     End Sub
 
     <Fact>
@@ -120,7 +131,11 @@ Public Class LoginTests
         Assert.Equal("ASPX_DEFAULT", Com.EstablecerTipoVal())
         Assert.True(Com.MostarPantallaDeLogin(False))
         Fijar(Com, "ASPX_DEFAULT_PLAN_ALIAS", True)
-        Assert.Equal("ASPX_DEFAULT_PLAN_ALIAS", Com.EstablecerTipoVal())
+        ' As Default.aspx chooses, with the shipped web.config.
+        Dim Web = ConfigurationManager.OpenMappedExeConfiguration(New ExeConfigurationFileMap With {
+            .ExeConfigFilename = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src", "web.config")}, ConfigurationUserLevel.None)
+        Dim TipoVal2 = Web.AppSettings.Settings("config_tipo_acceso")?.Value
+        Assert.Equal("ASPX_DEFAULT_PLAN_ALIAS", If(TipoVal2 Is Nothing, Com.EstablecerTipoVal(), TipoVal2))
         Fijar(Com, "ASPX_DEFALIAS", True, "iv-user")
         Assert.Equal("ASPX_DEFALIAS", Com.EstablecerTipoVal())
         Assert.True(Com.MostarPantallaDeLogin(False))

@@ -42,6 +42,26 @@ Public Class PasswordTests
     End Sub
 
     <Fact>
+    Public Sub DefaultNew_PasswordOfuscada_SeLeeComoLaCodificaBtoa()
+        Dim Com = NuevoComunArea()
+        Com.BaseDatos.Ejecutar("UPDATE usuarios SET password = 'maria123' WHERE dni = 1106")
+        Com.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET habilitado = true WHERE clave = 'LOGIN_ENCRIPTARPASSWORD'")
+        Try
+            Dim N = PasarPorLaEntrada()
+            N.Get("DefaultNew.aspx")
+            ' The browser's btoa: one byte a character.
+            Dim Btoa = Function(T As String) Convert.ToBase64String(Text.Encoding.GetEncoding("iso-8859-1").GetBytes(T))
+            N.Post("DefaultNew.aspx", New Dictionary(Of String, String) From {{"TextBoxUser", "1106"}, {"VTextBoxOldPass", "********"}, {"HTextBoxOldPass", Btoa("maria123")},
+                {"VTextBoxPass", "********"}, {"HTextBoxPass", Btoa("Año2024!")}, {"VTextBoxPassConfirm", "********"}, {"HTextBoxPassConfirm", Btoa("Año2024!")}, {"ButtonAceptarLogin", "Aceptar"}})
+            Assert.Equal(302, N.Status)
+            Dim Mensaje = ""
+            Assert.True(New cLogin(Com, Nothing).ValidarLogin_XDNI("1106", "Año2024!", "PLANWEB", "", "", True, False, Mensaje, "ASPX_DEFAULT"))
+        Finally
+            Com.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET habilitado = false WHERE clave = 'LOGIN_ENCRIPTARPASSWORD'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Defforgot_MailMalFormado_YMailConocidoVuelveALaEntradaConElMensaje()
         Dim N = PasarPorLaEntrada()
         N.Get("defforgot.aspx")

@@ -14,7 +14,7 @@ Namespace _Apunte
             If Com.MostrarPaginaDeLicencia Then
                 Pagina.Response.Redirect("./WFLicencia.aspx?app=" & HttpUtility.UrlEncode(Com.AppKey))
             Else
-                cUtilMisc.MensajeRedirect(Com.GetWord(Mensaje), Pagina.Response, Pagina.Session)
+                cUtilMisc.MensajeRedirect(Mensaje, Pagina.Response, Pagina.Session)
             End If
         End Sub
     End Class

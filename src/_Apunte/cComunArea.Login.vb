@@ -10,8 +10,8 @@ Namespace _Apunte
             "ASPX_DEFISBAN_GARNOVO", "ASPX_DEFBC"}
 
         ''' <summary>Formas de entrar con el formulario de usuario y contraseña.</summary>
-        Private Shared ReadOnly TiposValConFormulario As String() = {"ASPX_DEFLDAP", "ASPX_DEFLDAP2", "ASPX_DEFLDAP3", "ASPX_DEFLDAP4IRIS",
-            "ASPX_DEFLDAP_MULTIPLE", "ASPX_DEFSYSPROCESSREE", "ASPX_DEFSALUDMADRIDLDAP", "ASPX_DEFANAVWIN_S", "ASPX_DEFLCALRETIA", "ASPX_DEFCUSTOM",
+        Private Shared ReadOnly TiposValConFormulario As String() = {"ASPX_DEFSYSPROCESSREE", "ASPX_DEFLDAP", "ASPX_DEFLDAP2", "ASPX_DEFLDAP3", "ASPX_DEFLDAP4IRIS",
+            "ASPX_DEFLDAP_MULTIPLE", "ASPX_DEFSALUDMADRIDLDAP", "ASPX_DEFANAVWIN_S", "ASPX_DEFLCALRETIA", "ASPX_DEFCUSTOM",
             "ASPX_DEFAULT_PLAN_ALIAS", "ASPX_DEFAULT"}
 
         ''' <summary>La forma de entrar de la aplicación: la primera habilitada; ASPX_DEFAULT si no hay ninguna.</summary>

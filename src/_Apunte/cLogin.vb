@@ -55,7 +55,7 @@ Namespace _Apunte
 
         ''' <summary>
         ''' Comprueba que el usuario existe y que la contraseña es la suya (salvo que la validación no
-        ''' la compruebe). Un usuario sin contraseña no entra; con DetectarSinPassword queda en SinPassWord.
+        ''' la compruebe). Un usuario sin contraseña no entra y queda en SinPassWord; DetectarSinPassword decide el mensaje.
         ''' </summary>
         Public Function ValidarLogin_XDNI(ByVal DNI As String, ByVal Password As String, ByVal Aplicacion As String, ByVal Dominio As String, ByVal Traza As String,
                                           ByVal DetectarSinPassword As Boolean, ByVal NoChequeaPasswordEnBD As Boolean, ByRef Mensaje As String, ByVal TipoAutenticacion As String) As Boolean
@@ -67,7 +67,7 @@ Namespace _Apunte
             End If
             If Not NoChequeaPasswordEnBD Then
                 If cUtilCadena.IsNull(Us.Password) Then
-                    _SinPassWord = DetectarSinPassword
+                    _SinPassWord = True
                     Mensaje &= If(DetectarSinPassword, "¬El usuario no tiene contraseña", "¬Usuario o contraseña incorrectos")
                     Return False
                 End If

@@ -9,7 +9,7 @@ Namespace _Apunte
     ''' </summary>
     Public Class cUtilLoginLDAP
         Public Const MENSAJE_CONTINGENCIA As String = "¬Introduzca las credenciales para el modo contigencia."
-        Const MENSAJE_ERROR As String = "¬Usuario o contraseña incorrectos"
+        Const MENSAJE_ERROR As String = "Usuario o contraseña incorrectos"
 
         Protected Servidor As String = String.Empty
         Protected Dominio As String = String.Empty
@@ -37,7 +37,7 @@ Namespace _Apunte
             Try
                 If Not ServidorAccesible() Then
                     Mensaje = MENSAJE_CONTINGENCIA
-                    MensajeUsuario = "¬No se ha podido conectar con el servidor de validación"
+                    MensajeUsuario = "No se ha podido conectar con el servidor de validación"
                     MensajeTraza = "LDAP " & Servidor & ":" & Puerto & " no responde"
                     Return False
                 End If

@@ -75,6 +75,7 @@ Namespace _Comunes
         Public Sub MensajeRedirect(ByVal Mensaje As String, ByVal Response As HttpResponse, ByVal Session As HttpSessionState, Optional ByVal UrlRetorno As String = "",
                                    Optional ByVal TerminarRespuesta As Boolean = True, Optional ByVal Codigo As Integer = 0, Optional ByVal Abandonar As Boolean = False)
             Session("UltimoMensaje") = Mensaje
+            If Abandonar Then Session.Abandon()
             Response.Redirect(If(cUtilCadena.IsNull(UrlRetorno), "./WFInfo.aspx", UrlRetorno), TerminarRespuesta)
         End Sub
 

@@ -20,7 +20,7 @@ Namespace SaludMadridLDAP
             Dim Seguro As Boolean = Valores.Length > 2 AndAlso Valores(2).Trim = "1"
             Dim Ruta As String = "LDAP://" & Valores(0).Trim & ":" & If(Valores.Length > 3, Valores(3).Trim, If(Seguro, "636", "389")) & "/"
             Dim Tipo As AuthenticationTypes = If(Seguro, AuthenticationTypes.SecureSocketsLayer, AuthenticationTypes.None)
-            Mensaje = "¬Usuario o contraseña incorrectos"
+            Mensaje = "Usuario o contraseña incorrectos"
             If String.IsNullOrEmpty(Usuario) OrElse String.IsNullOrEmpty(Password) Then Return False
             Try
                 Dim Filtro As String = "(uid=" & Usuario.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29") & ")"
