@@ -1,4 +1,4 @@
--- Tokens de prueba (deftk), enlaces (WFPreviewAgenda) y agenda (WFProcesoPrint).
+-- Tokens de prueba (deftk), enlaces (WFPreviewAgenda) y agenda (WFProcesoPrint y los formularios de db/10_formularios.sql).
 CREATE TABLE enlaces (
     id serial PRIMARY KEY,
     tk varchar(100),

@@ -1,15 +1,5 @@
 -- Formularios y búsquedas: WFFormulario.aspx, WFBusquedaForm.aspx, WFListaActividades.aspx.
 
--- La agenda la crea db/06_tokens.sql; aquí solo si falta.
-CREATE TABLE IF NOT EXISTS agenda (
-    id serial PRIMARY KEY,
-    contrato integer,
-    asunto text,
-    descripcion text,
-    fecha timestamp,
-    estado text
-);
-
 -- Formularios: cada campo lee y escribe la columna de su tabla en la fila del registro (id).
 CREATE TABLE sys_formularios (
     id serial PRIMARY KEY,

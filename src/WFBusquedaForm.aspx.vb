@@ -225,7 +225,7 @@ Partial Class WFBusquedaForm
     ''' </summary>
     Protected Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
         If Not String.IsNullOrEmpty(pAux.pb_Com.Traducir) Then
-            Me.IframeResultados.Attributes("src") &= "&traducir=" & pAux.pb_Com.Traducir
+            Me.IframeResultados.Attributes("src") &= If(Me.IframeResultados.Attributes("src").Contains("?"), "&", "?") & "traducir=" & pAux.pb_Com.Traducir
         End If
     End Sub
 

@@ -18,6 +18,7 @@ Public Class FormulariosTests
         Cambios("Campo1") = "Reunión semanal"
         N.Post(Url, Cambios)
         Assert.Contains("alert('Se han guardado los datos')", N.Texto)
+        Assert.Equal(#2024-03-05 16:00#, Agenda(104, "fecha"))
         N.Get("WFFormulario.aspx?form=Actividad&id=104")
         Assert.Contains("value=""Reunión semanal"" name=""Campo1""", N.Texto)
         N.Get(Url)
@@ -25,6 +26,38 @@ Public Class FormulariosTests
         Assert.Contains("window.close();", N.Cuerpo)
         N.Get("WFFormulario.aspx?form=NoExiste&id=1")
         Assert.Contains("id=""DivFormulario"" class="" PWFondo """, N.Cuerpo)
+    End Sub
+
+    Private Shared Function Agenda(ByVal Id As Integer, ByVal Columna As String) As Object
+        Return New _Comunes.cSelect_(NuevoComunArea().BaseDatos, "SELECT " & Columna & " FROM agenda WHERE id = @id", "@id", Id).CampoSiExiste(0, Nothing)
+    End Function
+
+    <Fact>
+    Public Sub WFFormulario_SoloLecturaNoGuarda_BotonesSinCaja_RegistroNuevoConContrato()
+        Dim N = Navegador.Entrar("admin")
+        Dim Url = "WFFormulario.aspx?form=Actividad&id=101&cab=1&readonly=1"
+        N.Get(Url)
+        N.Post(Url, Boton("WFFormulario_GUARDAR"))
+        Assert.DoesNotContain("Se han guardado los datos", N.Texto)
+        N.Get("WFFormulario.aspx?form=panelcontrol.lanzadores&id=1&cab=1")
+        Assert.DoesNotContain("CampoB", N.Cuerpo)
+        Url = "WFFormulario.aspx?form=Actividad&id=900&cab=1"
+        N.Get(Url)
+        Dim Cambios = Boton("WFFormulario_GUARDAR")
+        Cambios("Campo1") = "Actividad nueva"
+        N.Post(Url, Cambios)
+        Assert.Contains("alert('Se han guardado los datos')", N.Texto)
+        Assert.Equal("Actividad nueva", Agenda(900, "asunto"))
+        Assert.Equal(1, Agenda(900, "contrato"))
+    End Sub
+
+    <Fact>
+    Public Sub EsquemaXML_DeUnFormulario_EsElDeSusTablas()
+        Dim Com = NuevoComunArea()
+        Dim Carpeta = IO.Path.Combine(Com.SessionAppPath, "EsquemaXML")
+        If IO.Directory.Exists(Carpeta) Then IO.Directory.Delete(Carpeta, True)
+        Com.GenerarEsquemaXMLV1("Actividad")
+        Assert.Equal({"agenda.xml"}, IO.Directory.GetFiles(Carpeta).Select(Function(F) IO.Path.GetFileName(F)))
     End Sub
 
     <Fact>
@@ -50,6 +83,8 @@ Public Class FormulariosTests
         Assert.Contains("<input type=""text"" name=""Campo5""", N.Cuerpo)
         Assert.Contains("<input type=""text"" name=""Campo6""", N.Cuerpo)
         Assert.Contains("id=""IframeResultados"" src=""./WFVacia.aspx""", N.Cuerpo)
+        N.Post("WFBusquedaForm.aspx?traducir=1", New Dictionary(Of String, String) From {{"__EVENTTARGET", "LinkButtonLimpiar"}})
+        Assert.Contains("id=""IframeResultados"" src=""./WFVacia.aspx?traducir=1""", N.Cuerpo)
     End Sub
 
     Private Shared Function Buscar(ByVal Contrato As Integer, ByVal IdBusqueda As String, ByVal ParamArray Criterios() As String) As String

@@ -70,7 +70,7 @@ Namespace _Apunte
             Next
         End Sub
 
-        ''' <summary>Escribe los valores en la fila IdRegistroDatos de cada tabla, que se crea si no existe.</summary>
+        ''' <summary>Escribe los valores en la fila IdRegistroDatos de cada tabla, que se crea si no existe (con el contrato de la sesión si la tabla lo lleva).</summary>
         Public Function GuardarValoresDelFormulario_(ByVal ContratoId As String, ByVal p2 As String, ByVal p3 As Boolean, ByVal p4 As Boolean, ByVal p5 As Boolean, ByVal p6 As Boolean, ByVal p7 As Boolean,
                                                      ByVal p8 As String, ByVal p9 As String, ByVal p10 As Boolean, ByVal p11 As Boolean, ByVal p12 As Boolean) As Boolean
             For Each Campos In CamposXTabla()
@@ -82,8 +82,14 @@ Namespace _Apunte
                 Next
                 Dim Asignaciones = String.Join(", ", L.Select(Function(E, i) E.Columna & " = @v" & i))
                 If BaseDatos.Ejecutar("UPDATE " & Campos.Key & " SET " & Asignaciones & " WHERE id = @id", Parametros.ToArray) = 0 Then
-                    BaseDatos.Ejecutar("INSERT INTO " & Campos.Key & " (id, " & String.Join(", ", L.Select(Function(E) E.Columna)) & ") VALUES (@id, " &
-                                       String.Join(", ", L.Select(Function(E, i) "@v" & i)) & ")", Parametros.ToArray)
+                    Dim Columnas = L.Select(Function(E) E.Columna).ToList
+                    Dim Valores = L.Select(Function(E, i) "@v" & i).ToList
+                    If Not New cSelect_(BaseDatos, "SELECT 1 FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = @tabla AND COLUMN_NAME = 'contrato'", "@tabla", Campos.Key).EOF Then
+                        Columnas.Add("contrato")
+                        Valores.Add("@contrato")
+                        Parametros.AddRange({"@contrato", MiCom.MiContratoId})
+                    End If
+                    BaseDatos.Ejecutar("INSERT INTO " & Campos.Key & " (id, " & String.Join(", ", Columnas) & ") VALUES (@id, " & String.Join(", ", Valores) & ")", Parametros.ToArray)
                 End If
             Next
             Return True

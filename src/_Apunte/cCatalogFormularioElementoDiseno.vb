@@ -33,7 +33,7 @@ Namespace _Apunte
             If V Is Nothing OrElse IsDBNull(V) Then
                 Valor = String.Empty
             ElseIf TypeOf V Is Date Then
-                Valor = CDate(V).ToString("yyyy-MM-dd")
+                Valor = CDate(V).ToString("yyyy-MM-dd HH:mm:ss")
             Else
                 Valor = V.ToString
             End If

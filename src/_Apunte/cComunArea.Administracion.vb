@@ -26,7 +26,7 @@ Namespace _Apunte
             End Get
         End Property
 
-        ''' <summary>Rehace en su carpeta el esquema XML V1 (de la tabla NombreFormulario, o entero).</summary>
+        ''' <summary>Rehace en su carpeta el esquema XML V1 (de las tablas del formulario NombreFormulario, o entero).</summary>
         Public Sub GenerarEsquemaXMLV1(Optional ByVal NombreFormulario As String = Nothing)
             cEsquemaXMLGenerador.GenerarEsquemaXML(Me, CarpetaEsquemaXML, If(NombreFormulario, String.Empty), cSys_EsquemaXMLBase.eVersionEsquemaXML.V1)
         End Sub

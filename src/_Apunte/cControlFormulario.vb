@@ -13,6 +13,7 @@ Namespace _Apunte
 
         Private pForm As cCatalogFormulario
         Private pInfoTocado As HiddenField
+        Private pSoloLectura As Boolean
 
         Public Property MostrarBotonDeGrabar As Boolean = True
         Public Property IncluirControlDeCambiosPropioAlCrearElFormulario As Boolean = True
@@ -54,8 +55,10 @@ Namespace _Apunte
 
         Public Sub ConstruirControl(Optional ByVal SoloLectura As Boolean = False, Optional ByVal p2 As Integer = 0, Optional ByVal p3 As Integer = 0, Optional ByVal p4 As Boolean = False, Optional ByVal p5 As Boolean = False)
             Controls.Clear()
+            pSoloLectura = SoloLectura
             Dim T As New Table With {.CssClass = " PWTablaFormulario "}
             For Each E As cCatalogFormularioElementoDiseno In pForm.ElementosDiseno
+                If E.TipoElementoDiseno = cCatalogFormularioElementoDiseno.eTipoElementoDiseno.Button Then Continue For
                 Dim Caja As New TextBox With {.ID = "Campo" & E.Id, .Text = E.Valor, .ReadOnly = SoloLectura, .CssClass = " form-control "}
                 Caja.Width = Unit.Pixel(E.Tamano)
                 If E.TipoElementoDiseno = cCatalogFormularioElementoDiseno.eTipoElementoDiseno.Memo Then Caja.TextMode = TextBoxMode.MultiLine
@@ -92,8 +95,9 @@ Namespace _Apunte
             End Try
         End Function
 
-        ''' <summary>Web2Form y SaveForm_; un error se muestra en la página.</summary>
+        ''' <summary>Web2Form y SaveForm_; un error se muestra en la página. Un formulario de solo lectura no se guarda.</summary>
         Public Function VolcarDatosYGuardar_(ByVal ContratoId As String, ByRef MensajeError As String, ByVal pEsDesdeWeb As Boolean, ByVal p4 As Boolean, ByVal p5 As Boolean, ByVal p6 As Boolean) As Boolean
+            If pSoloLectura Then Return False
             Web2Form(MensajeError)
             If SaveForm_(ContratoId, MensajeError, pEsDesdeWeb) Then Return True
             cUtilMisc.LogErrorYAlert(Me, MensajeError, pForm.MiCom, "VolcarDatosYGuardar_", Page, "MyBody")

@@ -31,16 +31,17 @@ Namespace _Apunte
     ''' </summary>
     Public Class cEsquemaXMLGenerador
 
-        ''' <summary>Esquema completo en la versión del esquema de la aplicación; Formulario (un nombre de tabla) lo limita a esa tabla.</summary>
+        ''' <summary>Esquema completo en la versión del esquema de la aplicación; Formulario (un nombre de formulario) lo limita a sus tablas.</summary>
         Public Shared Sub GenerarEsquemaXML_Completo(ByVal Com As cComunArea, ByVal Carpeta As String, ByVal Formulario As Object)
             Dim Version = If(Com.MiEsquemaXML Is Nothing, cSys_EsquemaXMLBase.eVersionEsquemaXML.V1, Com.MiEsquemaXML.Version)
             GenerarEsquemaXML(Com, Carpeta, CStr(If(Formulario, String.Empty)), Version)
         End Sub
 
-        Friend Shared Sub GenerarEsquemaXML(ByVal Com As cComunArea, ByVal Carpeta As String, ByVal Tabla As String, ByVal Version As cSys_EsquemaXMLBase.eVersionEsquemaXML)
+        Friend Shared Sub GenerarEsquemaXML(ByVal Com As cComunArea, ByVal Carpeta As String, ByVal Formulario As String, ByVal Version As cSys_EsquemaXMLBase.eVersionEsquemaXML)
             Directory.CreateDirectory(Carpeta)
             Dim S As New cSelect_(Com.BaseDatos, "SELECT CAST(TABLE_NAME AS varchar(128)), CAST(COLUMN_NAME AS varchar(128)), CAST(DATA_TYPE AS varchar(128)), CAST(IS_NULLABLE AS varchar(3)) FROM INFORMATION_SCHEMA.COLUMNS " &
-                                  "WHERE TABLE_SCHEMA NOT IN ('information_schema', 'pg_catalog') AND (@tabla = '' OR TABLE_NAME = @tabla) ORDER BY 1, ORDINAL_POSITION", "@tabla", Tabla)
+                                  "WHERE TABLE_SCHEMA NOT IN ('information_schema', 'pg_catalog') AND (@formulario = '' OR TABLE_NAME IN " &
+                                  "(SELECT c.tabla FROM sys_formularioscampos c JOIN sys_formularios f ON f.id = c.formulario WHERE f.nombre = @formulario)) ORDER BY 1, ORDINAL_POSITION", "@formulario", Formulario)
             Dim W As XmlWriter = Nothing
             Dim Actual As String = Nothing
             Do Until S.EOF
