@@ -10,6 +10,7 @@
 <head runat="server">
     <meta charset="utf-8">
     <title>Ejemplo de controles</title>
+    <link type="text/css" rel="stylesheet" href="Js/twbs/bootstrap-3.3.5/dist/css/bootstrap.min.css" />
 </head>
 <body runat="server" class="body" id="Mybody">
     <form id="form1" runat="server">
@@ -30,5 +31,7 @@
     <script type="text/javascript">
         function AuxVolcarTextArea(id) { return true; }
     </script>
+    <script src="Js/jquery/jquery-1.12.3.min.js" type="text/javascript"></script>
+    <script src="Js/twbs/bootstrap-3.3.5/dist/js/bootstrap.min.js" type="text/javascript"></script>
 </body>
 </html>

@@ -24,13 +24,16 @@ Partial Public Class WFEjemploControles
     Protected PreferenciasDeUsuario As cPreferenciasDeUsuario = Nothing
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        cCom = PrepararPagina_(Me, PreferenciasDeUsuario, False, Nothing, False)
+        Mybody.Attributes.Remove("onload")
+        cCom = PrepararPagina_(Me, PreferenciasDeUsuario, False, "./JsLibs/paginas/JSFormulario.js", False, False, True, 0, True)
         BarraPrincipal.InicializarCabecera(cCom, True)
         BarraPrincipal.Aniadir_procesos_desde_Variables_De_Sesion_(Session)
         BarraPrincipal.Aniadir_repositorios_desde_Variables_De_Sesion_(Session)
         BarraPrincipal.PintarTabs_(False, String.Empty)
         WUCFirma1.Pag = Me
         WUCFirma1.TxtCabecera = cCom.GetWord("¬Firma")
+        WUCFirma1.TxtCancelar = cCom.GetWord("¬Cancelar")
+        WUCFirma1.URLImagenCancelar = String.Empty
         WUCFirma1.Metodo_Guardar = AddressOf FirmaCerrada
         WUCResponder1.Pag_ = Me
         WUCResponder1.CCom = cCom
@@ -57,8 +60,8 @@ Partial Public Class WFEjemploControles
     ''' <summary>Se muestran los paneles que están en la pila modal.</summary>
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         Dim Pila = New _Comunes.cStringStack(Hidden_IndicativoModal.Value).ArrayPila
-        PanelFirma.Style("display") = If(Pila.Contains(PanelFirma.ID), "block", "none")
-        PanelResponder.Style("display") = If(Pila.Contains(PanelResponder.ID), "block", "none")
+        PanelFirma.Attributes("style") = "display:" & If(Pila.Contains(PanelFirma.ID), "block", "none")
+        PanelResponder.Attributes("style") = "display:" & If(Pila.Contains(PanelResponder.ID), "block", "none")
     End Sub
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload

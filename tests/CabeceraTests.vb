@@ -25,10 +25,24 @@ Public Class CabeceraTests
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"BarraPrincipal$BTLanzadorB1", ""}})
         Assert.Contains("alert('Lanzador ejecutado')", N.Texto)
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"BarraPrincipal$BTRepActionCab3", ""}})
-        Assert.Contains("alert('Lanzador ejecutado')", N.Texto)
+        Assert.Single(Regex.Matches(N.Texto, "alert\('Lanzador ejecutado'\)"))
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"BarraPrincipal$BTLanzadorCabB3", ""}})
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
+    End Sub
+
+    <Fact>
+    Public Sub Cabecera_CargaScriptsYEstilosConElMenuFacilCerrado()
+        Dim N = Navegador.Entrar("pepe")
+        Dim Pagina = N.Get("WFEjemploControles.aspx")
+        For Each Ruta In {"Js/jquery/jquery-1.12.3.min.js", "Js/twbs/bootstrap-3.3.5/dist/js/bootstrap.min.js", "Js/twbs/bootstrap-3.3.5/dist/css/bootstrap.min.css", "CssCmn/cCSS.css", "JsLibs/paginas/JSFormulario.js"}
+            Assert.Contains(Ruta & """", Pagina)
+            N.Get(Ruta)
+            Assert.Equal(200, N.Status)
+        Next
+        Assert.Matches("function menuFacil_Abrir\(\) \{\s*document.getElementById\('menuFacil_ventana'\).style.display = 'block';", N.Cuerpo)
+        Assert.Matches("function menuFacil_Cerrar\(\) \{\s*document.getElementById\('menuFacil_ventana'\).style.display = 'none';", N.Cuerpo)
+        Assert.Contains("#menuFacil_ventana { display: none; }", N.Get("CssCmn/cCSS.css"))
     End Sub
 
     Private Shared Function Cabecera(ByVal DNI As String) As WUCCabeceraPrincipal3

@@ -42,9 +42,11 @@ Public Class ControlesTests
         Assert.Equal("PanelFirma", Modal(N))
         Assert.Matches("id=""PanelFirma""[^>]*display:block", N.Cuerpo)
         Assert.Contains("src=""./HTMLVacia.htm""", N.Cuerpo)
+        Assert.Matches("id=""WUCFirma1_ButtonResponderCancelar"" title=""Cancelar"" src=""""", N.Cuerpo)
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"WUCFirma1$ButtonResponderCancelar.x", "1"}, {"WUCFirma1$ButtonResponderCancelar.y", "1"}})
         Assert.Equal("", Modal(N))
         Assert.Contains(">Firma cerrada<", N.Cuerpo)
+        Assert.Contains("id=""PanelFirma"" style=""display:none""", N.Cuerpo)
     End Sub
 
     <Fact>
@@ -57,6 +59,7 @@ Public Class ControlesTests
         Assert.Equal("PanelResponder", Modal(N))
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"WUCResponder1$TextBoxRespuesta", "una respuesta larga"}, {"WUCResponder1$ButtonResponderAceptar", "Aceptar"}})
         Assert.Contains(">Respuesta: una respue<", N.Cuerpo)
+        Assert.DoesNotContain("alert(", N.Cuerpo)
         Assert.Equal("", Modal(N))
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"ButtonAbrirRespuesta", "Responder"}})
         N.Post("WFEjemploControles.aspx", New Dictionary(Of String, String) From {{"WUCResponder1$TextBoxRespuesta", "otra"}, {"WUCResponder1$ButtonResponderCancelar", "Cancelar"}})

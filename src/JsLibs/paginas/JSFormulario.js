@@ -1,4 +1,4 @@
-// WFFormulario.aspx: cierre con aviso de cambios sin grabar y ajuste del marco que lo contiene.
+// WFFormulario.aspx y páginas con cabecera: cierre con aviso de cambios sin grabar, ajuste del marco que lo contiene y menú fácil.
 function ConfirmarCambiosAntesDeCerrar(idTocado, preguntar, mensaje) {
     var t = document.getElementById(idTocado);
     return !(preguntar && t && t.value === '1') || confirm(mensaje);
@@ -12,4 +12,10 @@ function RedimensionaIframe(idIframe) {
     if (!idIframe || (r && r.value === '0') || !window.parent || window.parent === window) return;
     var f = window.parent.document.getElementById(idIframe);
     if (f) f.style.height = document.body.scrollHeight + 'px';
+}
+function menuFacil_Abrir() {
+    document.getElementById('menuFacil_ventana').style.display = 'block';
+}
+function menuFacil_Cerrar() {
+    document.getElementById('menuFacil_ventana').style.display = 'none';
 }
