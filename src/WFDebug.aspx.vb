@@ -11,7 +11,7 @@ Public Class WFDebug
     Protected PreferenciasDeUsuario As cPreferenciasDeUsuario = Nothing
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        MiCom = PrepararPagina_(Me, PreferenciasDeUsuario, True)
+        MiCom = PrepararPagina_(Me, PreferenciasDeUsuario, True, Nothing, False)
         If MiCom.BaseDatos.debug Is Nothing Then
             Dim descript = MiCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado")
             MensajeRedirect(descript, Response, Session, "WFRepositorioForm.aspx", True, Nothing, False)

@@ -53,19 +53,24 @@ Public Class SesionTests
         Admin.Get("WFErr.aspx")
         Assert.Equal(200, Admin.Status)
         Assert.Contains("WFErr_txtsearch", Admin.Cuerpo)
-        Admin.PostJson("WFErr.aspx/BuscarEnLog", "{""texto"":""defwscontrol.iv-user=admin"",""desde"":""01/01/2000"",""hasta"":""""}")
+        Admin.PostJson("WFErr.aspx/BuscarEnLog", "{""texto"":""DEFWSCONTROL.IV-USER=ADMIN"",""desde"":""01/01/2000"",""hasta"":""""}")
         Assert.Equal(200, Admin.Status)
         Assert.Contains("""mensaje"":""defwscontrol.iv-user=admin""", Admin.Cuerpo)
+        Assert.Matches("""fecha"":""\d\d/\d\d/\d{4} \d\d:\d\d""", Admin.Cuerpo)
         Admin.PostJson("WFErr.aspx/BuscarEnLog", "{""texto"":""defwscontrol.iv-user=admin"",""desde"":""01/01/2100"",""hasta"":""""}")
         Assert.Contains("""Filas"":[]", Admin.Cuerpo)
     End Sub
 
     <Fact>
-    Public Sub WFDebug_FueraDeModoDebug_NoSeMuestra()
+    Public Sub WFDebug_FueraDeModoDebugOSinSesion_NoSeMuestra()
         Dim N = Navegador.Entrar("admin")
         N.Get("WFDebug.aspx")
         Assert.Equal(302, N.Status)
         Assert.Contains("WFRepositorioForm.aspx", N.Location)
+        Dim Anonimo As New Navegador
+        Anonimo.Get("WFDebug.aspx")
+        Assert.Equal(302, Anonimo.Status)
+        Assert.EndsWith("/DefaultLogic.aspx", Anonimo.Location)
     End Sub
 
     <Fact>

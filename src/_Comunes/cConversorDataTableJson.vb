@@ -3,8 +3,8 @@ Imports System.Web.Script.Serialization
 Namespace _Comunes
 
     ''' <summary>
-    ''' Convierte un DataTable devuelto por un método web en JSON: { Filas: [ { columna: valor } ] }
-    ''' (registrado en web.config; el serializador no sabe recorrer un DataTable).
+    ''' Convierte un DataTable devuelto por un método web en JSON: { Filas: [ { columna: valor } ] },
+    ''' las fechas como dd/MM/yyyy HH:mm (registrado en web.config; el serializador no sabe recorrer un DataTable).
     ''' </summary>
     Public Class cConversorDataTableJson
         Inherits JavaScriptConverter
@@ -17,7 +17,7 @@ Namespace _Comunes
 
         Public Overrides Function Serialize(ByVal obj As Object, ByVal serializer As JavaScriptSerializer) As IDictionary(Of String, Object)
             Dim Tabla = CType(obj, DataTable)
-            Dim Filas = Tabla.Rows.Cast(Of DataRow).Select(Function(F) Tabla.Columns.Cast(Of DataColumn).ToDictionary(Function(C) C.ColumnName, Function(C) If(IsDBNull(F(C)), Nothing, F(C)))).ToList
+            Dim Filas = Tabla.Rows.Cast(Of DataRow).Select(Function(F) Tabla.Columns.Cast(Of DataColumn).ToDictionary(Function(C) C.ColumnName, Function(C) If(IsDBNull(F(C)), Nothing, If(TypeOf F(C) Is Date, CDate(F(C)).ToString("dd/MM/yyyy HH:mm"), F(C))))).ToList
             Return New Dictionary(Of String, Object) From {{"Filas", Filas}}
         End Function
 

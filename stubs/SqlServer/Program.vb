@@ -2,7 +2,7 @@
 ' It listens on 127.0.0.1, speaks the part of TDS 7.4 (MS-TDS) that Mono's System.Data.SqlClient
 ' uses (PRELOGIN without encryption, LOGIN7, SQL batch, RPC sp_executesql and RPC by procedure name,
 ' transaction manager requests) and hands every statement to PostgreSQL through Npgsql, rewriting
-' the T-SQL the project sends (brackets, TOP, @variables, ISNULL, GETDATE, dbo., N'..', DECLARE/SET/
+' the T-SQL the project sends (brackets, TOP, @variables, ISNULL, GETDATE, LIKE, dbo., N'..', DECLARE/SET/
 ' EXEC ... OUTPUT batches). A stored procedure is a PostgreSQL function of the same lower-case name
 ' whose INOUT parameters are the procedure's OUTPUT parameters, in the same positions.
 ' Settings (App.config appSettings, or command line): Port (default 1433, or first argument),

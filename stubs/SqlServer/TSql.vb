@@ -200,6 +200,8 @@ Public Module TSql
                         Continue While
                     ElseIf up = "ISNULL" AndAlso nt IsNot Nothing AndAlso nt.T = "(" Then
                         sb.Append("COALESCE")
+                    ElseIf up = "LIKE" Then
+                        sb.Append("ILIKE")
                     ElseIf up = "GETDATE" AndAlso nt IsNot Nothing AndAlso nt.T = "(" Then
                         sb.Append("LOCALTIMESTAMP")
                         i = NextSig(toks, n) + 1 : prev = "" : Continue While
