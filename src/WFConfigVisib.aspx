@@ -8,7 +8,7 @@
     <meta name="viewport" content="width=device-width, initial-scale=1">
     <link runat="server" id="MyFavicon" rel="shortcut icon" href="~/Images/favicon.ico" />
     <link runat="server" id="MyStylesheet" type="text/css" rel="stylesheet" media="all" href="~/CssCmn/cCSS.css" />
-    <style id="DynamicStyles" runat="server" type="text/css"></style>
+    <style id="DynamicStyles" runat="server" type="text/css" enableviewstate="false"></style>
     <title>Configuración</title>
 </head>
 <body runat="server" class="body" id="MyBody">

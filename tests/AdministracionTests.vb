@@ -84,6 +84,7 @@ Public Class AdministracionTests
         Dim Txt = Regex.Match(N.Cuerpo, "<td class="" PWTableCell "" style=""text-align:left;"">OPCION_NUEVA</td>[\s\S]*?name=""(TxtOpcion_\d+)""").Groups(1).Value
         N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {
                {Txt, "valor nuevo"}, {"TxtNuevaOpcion", Nothing}, {"WFOpcionesButtonGuardarCambios2.x", "1"}, {"WFOpcionesButtonGuardarCambios2.y", "1"}}))
+        Assert.Single(Regex.Matches(N.Cuerpo, "#LinkVolver \{"))
 
         N.Get("WFConfigVisib.aspx")
         Assert.Matches("<input id=""CHK__CONFIG_FIRMA_CORREO"" type=""checkbox"" name=""CHK__CONFIG_FIRMA_CORREO"" checked=""checked"" />", N.Cuerpo)
