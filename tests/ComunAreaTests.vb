@@ -4,13 +4,15 @@ Imports _Apunte
 Public Class ComunAreaTests
 
     <Fact>
-    Public Sub GetWord_TraduceLoMarcadoYDejaLoDemas()
+    Public Sub GetWord_TraduceAlIdiomaDelUsuario_OSinTraduccionDaElValorPorDefecto()
         Dim Com = NuevoComunArea("en")
         Assert.Equal("The session has ended", Com.GetWord("¬La sesión ha finalizado"))
         Assert.Equal("Error: The session has ended", Com.GetWord("Error: ¬La sesión ha finalizado"))
         Assert.Equal("a Continue b Close", Com.GetWord("a [%¬Continuar%] b [%¬Cerrar%]"))
-        Assert.Equal("La sesión ha finalizado", Com.GetWord("La sesión ha finalizado"))
+        Assert.Equal("You have unread activities", Com.GetWord("Tiene actividades sin leer"))
         Assert.Equal("Texto sin traducción", Com.GetWord("¬Texto sin traducción"))
+        Assert.Equal("Menu fácil", Com.GetWord("¬cab.Menú Fácil", "Menu fácil"))
+        Assert.Equal("", Com.GetWord("¬cab.Ayuda", String.Empty))
         Assert.Equal("def", Com.GetWord(Nothing, "def"))
     End Sub
 

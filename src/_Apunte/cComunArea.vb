@@ -166,16 +166,16 @@ Namespace _Apunte
         End Property
 
         ''' <summary>
-        ''' Traduce al idioma del usuario el texto marcado con ¬ (todo lo que sigue a la marca) o los
-        ''' segmentos [%¬...%]; el texto sin marca se devuelve tal cual.
+        ''' Traduce al idioma del usuario el texto (lo que sigue a la marca ¬, si la lleva) o los
+        ''' segmentos [%¬...%]; sin traducción devuelve ValorPorDefecto si se da, o el texto sin la marca.
         ''' </summary>
         Public Function GetWord(ByVal Texto As String, Optional ByVal ValorPorDefecto As String = Nothing) As String
             If Texto Is Nothing Then Return If(ValorPorDefecto, String.Empty)
             If Texto.Contains("[%¬") Then
                 Return Text.RegularExpressions.Regex.Replace(Texto, "\[%¬(.*?)%\]", Function(M) MiIdioma.GetTextoIdioma(M.Groups(1).Value, Nothing, ""))
             End If
-            Dim ix = Texto.IndexOf("¬"c)
-            If ix < 0 Then Return Texto
+            Dim ix = Math.Max(Texto.IndexOf("¬"c), 0)
+            If ValorPorDefecto IsNot Nothing AndAlso Not MiIdioma.TieneTextoIdioma(Texto.Substring(ix)) Then Return ValorPorDefecto
             Return Texto.Substring(0, ix) & MiIdioma.GetTextoIdioma(Texto.Substring(ix), Nothing, "")
         End Function
 
