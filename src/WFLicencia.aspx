@@ -6,7 +6,7 @@
     <meta charset="utf-8">
     <meta id="MiXUACOMPATIBLE" runat="server" http-equiv="X-UA-Compatible" content="IE=edge" />
     <link runat="server" id="MyFavicon" rel="shortcut icon" href="Images/favicon.ico" />
-    <link runat="server" id="JqueryUiCSS" type="text/css" rel="stylesheet" href="~/Js/twbs/bootstrap-3.3.5/css/bootstrap.min.css" />
+    <link runat="server" id="JqueryUiCSS" type="text/css" rel="stylesheet" href="~/Js/twbs/bootstrap-3.3.5/dist/css/bootstrap.min.css" />
     <link runat="server" id="MyStylesheet" type="text/css" rel="stylesheet" media="all" href="~/CssCmn/cCSS.css" />
     <title>Licencia</title>
 </head>

@@ -66,7 +66,7 @@ Public Class WFLicencia
     ' controls are rendered.
     If Not cCom.MostrarPaginaDeLicencia Then
       OcultarPaginadelicencias()
-      Call cUtilMisc.MensajeRedirect("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Response, Session, "wfLicencia.Page_Load")
+      Call cUtilMisc.MensajeRedirect("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Response, Session, "")
     Else
       ' Without an employee, SuperAdmin stays False, so management is hidden whenever a licence
       ' exists.

@@ -32,6 +32,9 @@ Public Class LicenciaTests
         Assert.Contains("No hay licencia", N.Texto)
         Assert.Matches("name=""ButtonCrearSolicitud"" value=""Crear solicitud de licencia""", N.Texto)
         Assert.DoesNotContain("BtSolic", N.Cuerpo)
+        Dim Estilos As New Navegador
+        Estilos.Get(Campo(N.Cuerpo, "href=""([^""]*bootstrap.min.css)"""))
+        Assert.Equal(200, Estilos.Status)
 
         N.Post("WFLicencia.aspx", New Dictionary(Of String, String) From {{"ButtonCrearSolicitud", "Crear solicitud de licencia"}})
         Dim Id = Campo(N.Cuerpo, "name=""BtSolic([0-9a-f]{32})""")
@@ -156,6 +159,11 @@ Public Class LicenciaTests
             C = Entrar(NuevoComunArea())
             Assert.EndsWith("/WFInfo.aspx", C.Response.RedirectLocation)
             Assert.Equal("No hay licencia", C.Session("UltimoMensaje"))
+            Dim N As New Navegador
+            N.Get("WFLicencia.aspx")
+            Assert.EndsWith("/WFInfo.aspx", N.Location)
+            N.Get("WFInfo.aspx")
+            Assert.Contains("El recurso al que intenta acceder no se encuentra o está deshabilitado", N.Texto)
         Finally
             Com.BaseDatos.Ejecutar("UPDATE sys_configuracionweb SET habilitado = true WHERE clave = 'ASPX_WFLICENCIA'")
         End Try
