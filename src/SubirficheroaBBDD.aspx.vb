@@ -17,7 +17,7 @@ Public Class SubirFicheroABBDD
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim Url As String = Request.QueryString("url").Replace("%26", "&")
+        Dim Url As String = Request.QueryString("url")?.Replace("%26", "&")
         Dim Tablae As String = Request.QueryString("tabla")
         Dim NomCol_Fic As String = Request.QueryString("colF")
         Dim NomCol_Nom As String = Request.QueryString("colN")
@@ -71,6 +71,8 @@ Public Class SubirFicheroABBDD
                             Array.Copy(buffd, 0, [partial], [partial].Length - bytesread, bytesread)
 
                         Loop While bytesread > 0
+                        sr.Close()
+                        wResponse.Close()
 
                         If [partial].Length > 0 Then
 

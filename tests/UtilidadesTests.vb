@@ -19,33 +19,36 @@ Public Class UtilidadesTests
     End Sub
 
     <Fact>
-    Public Sub SubirficheroaBBDD_GuardaLosBytesServidos_YSinParametroSoloEscribeElLog()
-        Dim Datos(9999) As Byte
-        Call New Random().NextBytes(Datos)
+    Public Sub SubirficheroaBBDD_GuardaLosBytesServidosUnaYOtraVez_YSinUrlSoloEscribeElLog()
         Dim Puerto = PuertoLibre()
+        Dim Bd = NuevoComunArea().BaseDatos
         Using Servidor As New HttpListener
             Servidor.Prefixes.Add("http://127.0.0.1:" & Puerto & "/")
             Servidor.Start()
-            Dim Sirve = Servidor.GetContextAsync().ContinueWith(Sub(T)
-                                                                     T.Result.Response.OutputStream.Write(Datos, 0, Datos.Length)
-                                                                     T.Result.Response.Close()
-                                                                 End Sub)
-            Dim N As New Navegador
-            N.Get("SubirficheroaBBDD.aspx?url=" & Uri.EscapeDataString("http://127.0.0.1:" & Puerto & "/f.bin") & "&tabla=documentos&colF=fichero&colN=nombre&fich=f.bin&condCol=id&condVal=1")
-            Assert.Equal(200, N.Status)
-            Assert.True(Sirve.Wait(10000))
+            For i = 1 To 5
+                Dim Datos(i * 999) As Byte
+                Call New Random().NextBytes(Datos)
+                Dim Sirve = Servidor.GetContextAsync().ContinueWith(Sub(T)
+                                                                         T.Result.Response.ContentLength64 = Datos.Length
+                                                                         T.Result.Response.OutputStream.Write(Datos, 0, Datos.Length)
+                                                                         T.Result.Response.Close()
+                                                                     End Sub)
+                Dim N As New Navegador
+                N.Get("SubirficheroaBBDD.aspx?url=" & Uri.EscapeDataString("http://127.0.0.1:" & Puerto & "/f.bin") & "&tabla=documentos&colF=fichero&colN=nombre&fich=f" & i & ".bin&condCol=id&condVal=1")
+                Assert.Equal(200, N.Status)
+                Assert.True(Sirve.Wait(10000))
+                Dim S As New cSelect_(Bd, "SELECT fichero, nombre FROM documentos WHERE id = @id", "@id", 1)
+                Assert.Equal(Datos, CType(S.Campo(0), Byte()))
+                Assert.Equal("f" & i & ".bin", S.Campo(1))
+            Next
         End Using
-        Dim Bd = NuevoComunArea().BaseDatos
-        Dim S As New cSelect_(Bd, "SELECT fichero, nombre FROM documentos WHERE id = @id", "@id", 1)
-        Assert.Equal(Datos, CType(S.Campo(0), Byte()))
-        Assert.Equal("f.bin", S.Campo(1))
 
         Dim Nombre = Guid.NewGuid.ToString("N")
         Dim Sin As New Navegador
-        Sin.Get("SubirficheroaBBDD.aspx?url=http://127.0.0.1:1/x&tabla=documentos&colF=fichero&colN=nombre&fich=" & Nombre & "&condCol=id")
+        Sin.Get("SubirficheroaBBDD.aspx?tabla=documentos&colF=fichero&colN=nombre&fich=" & Nombre & "&condCol=id&condVal=1")
         Assert.Equal(200, Sin.Status)
         Dim Log = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src", "TmpFiles", "SubirficheroaBBDD_Log.txt"))
-        Assert.Matches("fich=" & Nombre & " condCol=id condVal=\r?\nNo se han especificado todos los parametros necesarios", Log)
+        Assert.Matches("url= tabla=documentos colF=fichero colN=nombre fich=" & Nombre & " condCol=id condVal=1\r?\nNo se han especificado todos los parametros necesarios", Log)
         Assert.True(New cSelect_(Bd, "SELECT fichero FROM documentos WHERE nombre = @n", "@n", Nombre).EOF)
     End Sub
 
