@@ -74,6 +74,10 @@ Public Class AdministracionTests
     Public Sub WFConfigVisib_GuardaElementoYOpcionAniadida()
         Dim N = Navegador.Entrar("admin")
         N.Get("WFConfigVisib.aspx")
+        For Each Id In {"WFOpcionesButtonGuardarCambios2", "BTActEstatic", "BTEsquemaXMLV", "LinkVolver"}
+            Assert.True(Navegador.TamanioImagen(Regex.Match(N.Cuerpo, "#" & Id & " \{ background-image:url\('([^']*)'\)").Groups(1).Value).Min >= 16, Id)
+        Next
+        Assert.Contains(".PWCabButton { display: inline-block; width: 32px; height: 32px;", New Navegador().Get("CssCmn/cCSS.css"))
         N.Post("WFConfigVisib.aspx", Campos(N, New Dictionary(Of String, String) From {
                {"TXT__CONFIG_FIRMA_CORREO", "Un saludo"}, {"CHK__CONFIG_FIRMA_CORREO", "on"},
                {"WFOpcionesButtonGuardarCambios2.x", "1"}, {"WFOpcionesButtonGuardarCambios2.y", "1"}}))

@@ -42,7 +42,9 @@ Public Class CabeceraTests
         Next
         Assert.Matches("function menuFacil_Abrir\(\) \{\s*document.getElementById\('menuFacil_ventana'\).style.display = 'block';", N.Cuerpo)
         Assert.Matches("function menuFacil_Cerrar\(\) \{\s*document.getElementById\('menuFacil_ventana'\).style.display = 'none';", N.Cuerpo)
-        Assert.Contains("#menuFacil_ventana { display: none; }", N.Get("CssCmn/cCSS.css"))
+        Dim Estilos = N.Get("CssCmn/cCSS.css")
+        Assert.Contains("#menuFacil_ventana { display: none; }", Estilos)
+        Assert.Contains(".PWBarraCero a:empty { padding: 0 8px;", Estilos)
     End Sub
 
     Private Shared Function Cabecera(ByVal DNI As String) As WUCCabeceraPrincipal3

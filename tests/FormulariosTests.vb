@@ -14,6 +14,11 @@ Public Class FormulariosTests
         N.Get(Url)
         Assert.Contains("value=""Reunión de equipo"" name=""Campo1""", N.Texto)
         Assert.Contains(">Actividad</span>", N.Cuerpo)
+        Dim Iconos = Regex.Matches(N.Cuerpo, "id=""WFFormulario_(?:GUARDARySALIR|GUARDAR|CERRAR)""[^>]*src=""([^""]*)""")
+        Assert.Equal(3, Iconos.Count)
+        For Each Icono As Match In Iconos
+            Assert.True(Navegador.TamanioImagen(Icono.Groups(1).Value).Min >= 16, Icono.Value)
+        Next
         Dim Cambios = Boton("WFFormulario_GUARDAR")
         Cambios("Campo1") = "Reunión semanal"
         N.Post(Url, Cambios)

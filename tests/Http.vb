@@ -33,6 +33,13 @@ Public Class Navegador
         Return N
     End Function
 
+    ''' <summary>Width and height of the GIF or PNG image at this address of a page.</summary>
+    Public Shared Function TamanioImagen(ByVal Ruta As String) As Integer()
+        Dim B = New WebClient().DownloadData(Base & "/" & Ruta.TrimStart("."c, "/"c))
+        If B(0) = &H89 Then Return {B(18) * 256 + B(19), B(22) * 256 + B(23)}
+        Return {B(7) * 256 + B(6), B(9) * 256 + B(8)}
+    End Function
+
     Public Function [Get](ByVal Ruta As String, Optional ByVal Extra As Dictionary(Of String, String) = Nothing) As String
         Return Pedir("GET", Ruta, Nothing, Extra)
     End Function

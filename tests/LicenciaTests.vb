@@ -40,6 +40,9 @@ Public Class LicenciaTests
         Dim Id = Campo(N.Cuerpo, "name=""BtSolic([0-9a-f]{32})""")
         Assert.NotEmpty(Id)
         Assert.Contains("name=""BtDel" & Id & """", N.Cuerpo)
+        For Each Boton In {"BtSolic", "BtDel"}
+            Assert.True(Navegador.TamanioImagen(Campo(N.Cuerpo, "name=""" & Boton & Id & """[^>]*src=""([^""]*)""")).Min >= 16, Boton)
+        Next
         Assert.Contains(Date.Now.ToString("dd/MM/yyyy"), N.Texto)
         Dim Pagina = N.Cuerpo
 
