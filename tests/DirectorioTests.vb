@@ -9,6 +9,18 @@ Imports _Apunte
 ''' slapd directory and the sign-in services stand-in started by start.sh (people pepe, john, admin, luis).
 ''' </summary>
 Public Class DirectorioTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' Mono aborts the reader thread of an LDAP connection that is finalized while still open, and that abort can
+    ''' end the process. After each test, slapd closes the idle connections (idletimeout 3, checked every 1.5 s)
+    ''' before they are finalized.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.Sleep(5000)
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+    End Sub
 
     ''' <summary>Common area with the mode's keys enabled, as when the mode is configured.</summary>
     Private Shared Function ComCon(ByVal ParamArray Claves() As String) As cComunArea
