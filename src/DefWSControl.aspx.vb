@@ -95,12 +95,12 @@ Public Class defwscontrol
 
             Dim mensaje As String = String.Empty
             Dim UserPorAlias As String = Request.Form(sAlias)
-            If cUtilCadena.IsNull(UserPorAlias) Then
+            If cUtilCadena.IsNull(UserPorAlias) OrElse Request.Headers(sAlias) IsNot Nothing Then
                 UserPorAlias = Request.Headers(sAlias)
                 MiCom.Log("defwscontrol." & sAlias & "=" & UserPorAlias, "TRAZA", "", "")
 
 
-                If Request.QueryString("pruebasalias") IsNot Nothing Then
+                If Request.QueryString("pruebasalias") IsNot Nothing AndAlso MiCom.Habilitado("CONFIG_DESARROLLO") Then
                     UserPorAlias = Request.QueryString("pruebasalias")
                     MiCom.Log("defwscontrol.pruebasalias=" & UserPorAlias, "TRAZA", "", "")
                 End If
@@ -189,7 +189,7 @@ Public Class defwscontrol
     End Sub
     Sub ErrorRedirect(ByVal mensaje As String)
         Dim laExc As New cCIBException(mensaje)
-        Application("UltimaExcepcion") = laExc
+        Session("UltimaExcepcion") = laExc
         If MiCom IsNot Nothing Then
             MiCom.Log("defwscontrol.Exception=" & laExc.Message, "TRAZA", "", "")
             MiCom.Log(laExc)

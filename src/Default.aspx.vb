@@ -335,7 +335,7 @@ Partial Public Class _Default
                 End Select
             Else
                 PAux = CType(Session("Default_Login"), cDefaultAux_)
-                If PAux.Log Is Nothing Then CargaInicial(RkeyApp)
+                If PAux Is Nothing OrElse PAux.Log Is Nothing Then CargaInicial(RkeyApp)
                 BD.ReAbrir()
             End If
         End If
@@ -1023,6 +1023,7 @@ Partial Public Class _Default
                         CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFSALUDMADRIDLDAP", AuxUsername, "Err.Valid.Plan:" + Mensaje, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
                         Return False
                     End If
+                    Return True
 
                 Else
                     CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFSALUDMADRIDLDAP", AuxUsername, "Err:" + MENSAJE_X_TRAZA, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
@@ -1277,6 +1278,8 @@ Partial Public Class _Default
                         MensajeUser = Mensaje
                         Return False
                     End If
+                Else
+                    Return False
                 End If
             End If
 
@@ -1629,7 +1632,7 @@ Partial Public Class _Default
             Mensaje = Mensaje + RecibirPor_ + "="
 
             ValorDelAliasRecibido = Request.Form(RecibirPor_)
-            If ValorDelAliasRecibido Is Nothing Or ValorDelAliasRecibido = String.Empty Then ValorDelAliasRecibido = Request.Headers(RecibirPor_)
+            If ValorDelAliasRecibido Is Nothing Or ValorDelAliasRecibido = String.Empty Or Request.Headers(RecibirPor_) IsNot Nothing Then ValorDelAliasRecibido = Request.Headers(RecibirPor_)
 
             Mensaje = Mensaje + ValorDelAliasRecibido
 
@@ -1973,6 +1976,8 @@ Partial Public Class _Default
                                 Dim Login As New _Apunte.cLogin(CCom, Request)
                                 CCom.BuscarDatosGenerales_ConPersonalId_(Usotel.DNI)
                                 CCom.CargarConfiguracionYVisibilidades(System.Configuration.ConfigurationManager.AppSettings, False)
+                            Else
+                                Return False
                             End If
                             CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFUFLDAP", User, pGetNameInLoginOK(CCom), cUtilLogin.eFormatoTraza.Ninguno), "LOGINOK", "", "")
 
@@ -2042,7 +2047,7 @@ Partial Public Class _Default
 
                         If Usotel.LoadXAlias(Usertext) Then
 
-                            If PAux.Log.ValidarLogin_XDNI(Usotel.DNI, Usotel.Password, "XUFLDAP2:" + EF2.ResultadoLogon, String.Empty, PLANWEB, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
+                            If PAux.Log.ValidarLogin_XDNI(Usotel.DNI, Usotel.Password, "PLANWEB", String.Empty, "XUFLDAP2:" + EF2.ResultadoLogon, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
                                 Me.Session.Add("VariablesGlobales", CCom)
 
                                 Dim Login As New _Apunte.cLogin(CCom, Request)

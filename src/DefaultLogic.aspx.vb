@@ -83,7 +83,7 @@ Public Class WEndSession
         End If
 
         'Begin Idioma de la página
-        If (MiCom IsNot Nothing) AndAlso (MiCom.BaseDatos.Conectado) Then
+        If (MiCom IsNot Nothing) AndAlso (MiCom.BaseDatos.Conectado) AndAlso Request.UserLanguages IsNot Nothing Then
             Dim objCultura As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture(System.Web.HttpContext.Current.Request.UserLanguages(0))
             If objCultura IsNot Nothing Then
                 ' A browser language of "en-US" gives "en", so texts load from "textoen".

@@ -132,7 +132,7 @@ Partial Public Class DefaultNew
                 Dim MensajeNoEncontrado As String = pCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado")
                 cUtilMisc.MensajeRedirect(MensajeNoEncontrado, Response, Session)
             Catch
-                Dim MensajeNoPermitido As String = pCom.GetWord("Error:Acceso no permitido")
+                Dim MensajeNoPermitido As String = "Error:Acceso no permitido"
                 cUtilMisc.MensajeRedirect(MensajeNoPermitido, Response, Session)
             End Try
         End If
@@ -142,7 +142,7 @@ Partial Public Class DefaultNew
         ' Stores the working object back into the session on every request, so the next postback
         ' finds it at Page_Load.
         Session.Add("Default_Login", PAux)
-        cUtilMisc.SalirDeLaPagina(PAux.pb_Com, Session)
+        cUtilMisc.SalirDeLaPagina(PAux?.pb_Com, Session)
     End Sub
 
     Public Sub PresentacionPagina()
@@ -255,8 +255,9 @@ Partial Public Class DefaultNew
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonAceptarLogin.Click
         Dim resu As Boolean
-        ' A failure in CustomValidatorU (length or characters) stops the change here.
-        If Page.IsValid = False Then Exit Sub
+        ' A page that is not shown, e.g. with no login state, or a failure in CustomValidatorU
+        ' (length or characters) stops the change here.
+        If Not pEsVisible OrElse Page.IsValid = False Then Exit Sub
         resu = DarDeAltaPassword_pre()
 
     End Sub
@@ -465,6 +466,7 @@ Partial Public Class DefaultNew
 
 
     Protected Sub CustomValidatorU_ServerValidate(source As Object, args As ServerValidateEventArgs) Handles CustomValidatorU.ServerValidate
+        If Not pEsVisible Then Exit Sub
 
         Dim MaxLoginLen As Integer = PAux.Log.MaxCharLogin
         Dim strLogin As String = args.Value

@@ -52,7 +52,7 @@ Public Class SubirFicheroABBDD
 
                 wRequest = WebRequest.Create(Url)
 
-                If Not wRequest Is Nothing Then
+                If TypeOf wRequest Is HttpWebRequest Then
                     wResponse = wRequest.GetResponse()
                     If Not wResponse Is Nothing Then
                         sr = wResponse.GetResponseStream
@@ -87,10 +87,11 @@ Public Class SubirFicheroABBDD
                             cmd.Parameters.Add("@condicion", SqlDbType.NVarChar).Value = NomCondVal
 
                             cnn.Open()
-
-                            cmd.ExecuteNonQuery()
-
-                            cnn.Close()
+                            Try
+                                cmd.ExecuteNonQuery()
+                            Finally
+                                cnn.Close()
+                            End Try
                         Else
                             cEscribe = New GestorFicherosLog(Me.RutaLog)
                             cEscribe.EscribeCabecera(Url, Tablae, NomCol_Fic, NomCol_Nom, NomFich, NomCondCol, NomCondVal)

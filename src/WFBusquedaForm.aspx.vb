@@ -42,7 +42,7 @@ Partial Class WFBusquedaForm
     Protected Class cWFBusquedaFormAux_
         Inherits cAuxPage_
 
-        Public pBusquedas As New Collection
+        Public pBusquedas As Collection = Nothing
         Public URLPrimervistazoDefault As String = ""
         Public IframeResultadosSRC As String = ""
         Public Busqueda As cBusqueda = Nothing
@@ -224,7 +224,7 @@ Partial Class WFBusquedaForm
     ''' Runs after the click handlers, so src set by them also gets the parameter.
     ''' </summary>
     Protected Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
-        If Not String.IsNullOrEmpty(pAux.pb_Com.Traducir) Then
+        If Not String.IsNullOrEmpty(pAux.pb_Com.Traducir) AndAlso Not Me.IframeResultados.Attributes("src").Contains("traducir=") Then
             Me.IframeResultados.Attributes("src") &= If(Me.IframeResultados.Attributes("src").Contains("?"), "&", "?") & "traducir=" & pAux.pb_Com.Traducir
         End If
     End Sub

@@ -677,9 +677,10 @@ Partial Public Class WFConfigVisib
 
             cEsquemaXMLGenerador.GenerarEsquemaXML_Completo(cCom, NombreCarpeta, Nothing)
 
-            Dim oZip As ZipFile = New Ionic.Zip.ZipFile
-            oZip.AddDirectory(NombreCarpeta)
-            oZip.Save(NombreZip)
+            Using oZip As ZipFile = New Ionic.Zip.ZipFile
+                oZip.AddDirectory(NombreCarpeta)
+                oZip.Save(NombreZip)
+            End Using
             ' Only the working folder is removed. The .GZ file stays in TmpFiles for OpenFile to
             ' serve. Its content is a zip archive despite the extension.
             MyDi.Delete(True)
@@ -715,9 +716,10 @@ Partial Public Class WFConfigVisib
     Protected Sub BtnAniadirOpcion_click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnAniadirOpcion.Click
         preventNewSession()
         Try
-            ' A False result covers invalid or repeated names. On success the options table is
-            ' rebuilt so the new option gets an input.
-            If cCom.MisOpciones.Aniadir_Opcion(TxtNuevaOpcion.Text) Then
+            ' Options are added only in application-wide mode with its access. A False result also
+            ' covers invalid or repeated names. On success the options table is rebuilt so the new
+            ' option gets an input.
+            If TengoAccesoAEstaPagina(PUsr) AndAlso pModo = eModoFuncionamiento.ConfiguracionGenericaDeLaAplicacion AndAlso cCom.MisOpciones.Aniadir_Opcion(TxtNuevaOpcion.Text) Then
                 TxtNuevaOpcion.Text = String.Empty
                 Me.CargarOpciones()
             Else

@@ -60,6 +60,7 @@ Public Class WFFormulario
     Protected pResizewindow As String = String.Empty
     '225500
     Protected pMostrarBotonDeGrabar As Boolean = True
+    Protected pCerrado As Boolean = False
 
     'Aqui guardaremos si queremos redimensionar
     Protected pRedimensionarPagina As Boolean = False
@@ -215,6 +216,7 @@ Public Class WFFormulario
                     End If
 
                 Catch ex As Exception
+                    cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "Page_Load", Me, MyBody.ID)
 
                 End Try
                 '%%%%%%%%%%%%%%%%%%% FIN Collection OcultarControlesModal %%%%%%%%%%%%%%%%%%%
@@ -291,7 +293,7 @@ Public Class WFFormulario
         '#21060  [Pendientes UD Nª 29] - Pte - 0021060: [Pendientes UD Nª 29] Inconsistencia entre las pestañas y los botones del formulario (Administrador Aplicación)
 
         'PB 6577 Habrá veces que dada la forma de navegación deberíamos cerrar el formulario y no mostrarlo, porque una vez cerrado no hay más opciones
-        Dim ofi As Object = Request.QueryString("WFFormulario" & pIdentif)
+        Dim ofi As Object = Session("WFFormulario" & pIdentif)
 
         'PB 6830 Si es postback no necesitamos leer más datos, ya que no habrá ningún otro WFFramework con el id
         If Not IsPostBack Then
@@ -429,10 +431,10 @@ Public Class WFFormulario
 
     ''' <summary>
     ''' Unload runs on every request, so the current pAux is written back under the same key that
-    ''' RecuperarDatosTrasPostback reads on the next postback.
+    ''' RecuperarDatosTrasPostback reads on the next postback, unless the form was closed.
     ''' </summary>
     Protected Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload
-        Session.Item("WFFormulario" & pIdentif) = pAux
+        If Not pCerrado Then Session.Item("WFFormulario" & pIdentif) = pAux
         cUtilMisc.SalirDeLaPagina(pAux.pb_Com, Session)
     End Sub
 
@@ -704,6 +706,7 @@ Public Class WFFormulario
     Protected Sub WFFormulario_CERRAR_Click(sender As Object, e As EventArgs)
         Try
             Session.Remove("WFFormulario" & pIdentif)
+            pCerrado = True
             DivFormulario.Controls.Clear()
 
             ' When the page was opened from a token, closing goes on to WFAbandon.aspx instead of

@@ -42,10 +42,10 @@ Public Class WFInfo
 
         If (Request.QueryString("exception") = "1") Then
 
-            Dim x As Exception = CType(Application("UltimaExcepcion"), Exception)
+            Dim x As Exception = CType(Session("UltimaExcepcion"), Exception)
             ' Removed so a stored exception is shown only once; if none is stored, the
             ' query-string message is handled instead.
-            Application.Remove("UltimaExcepcion")
+            Session.Remove("UltimaExcepcion")
 
             If Not x Is Nothing Then
                 MensajeRecibido = x.Message

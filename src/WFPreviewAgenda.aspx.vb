@@ -18,6 +18,7 @@ Public Class WFPreviewAgenda
 
             Dim wApp As String = Request.QueryString("app")
             comArea = cUtilMisc.Inicializar_ComunAreaYBD_(Request.PhysicalApplicationPath, System.Configuration.ConfigurationManager.AppSettings, msgError, wApp, Nothing, False, False)
+            If comArea Is Nothing Then MensajeError.InnerText += msgError.Replace("¬", String.Empty) : Exit Sub
 
 
             Dim IdEnlace As String = Request.QueryString("IdEnlace")

@@ -16,7 +16,10 @@ Public Class WFRedirect
             End If
             If ix > 0 Then
                 Est = Est.Substring(ix + 5, Est.Length - 5 - ix)
-                MyBody.Attributes("onload") = "location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Est) & "';"
+                Dim Destino As Uri = Nothing
+                If Uri.TryCreate(Request.Url, Est.Replace("\", "/"), Destino) AndAlso Destino.GetLeftPart(UriPartial.Authority) = Request.Url.GetLeftPart(UriPartial.Authority) Then
+                    MyBody.Attributes("onload") = "location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Est) & "';"
+                End If
             End If
         Catch ex As Exception
 

@@ -529,7 +529,7 @@ Public Class WFSelectorGeneral
         Dim DespuesDe As String = "?"
 
         If Not SQLstring.StartsWith(Palabra) Then AntesDe = SQLstring.Substring(Pos - 1, 1)
-        If Not SQLstring.EndsWith(Palabra) Then DespuesDe = SQLstring.Substring(Pos + Palabra.Length, 1)
+        If Pos + Palabra.Length < SQLstring.Length Then DespuesDe = SQLstring.Substring(Pos + Palabra.Length, 1)
 
         If Not (Caracteres.Contains(AntesDe) Or Caracteres.Contains(DespuesDe)) Then Return True
 

@@ -905,7 +905,7 @@ Partial Public Class WUCCabeceraPrincipal3
     Protected Sub GenerarRepositorioXML(ByVal sender As Object, ByVal e As EventArgs)
         Try
             If pCCom.MiEsquemaXML Is Nothing Then
-                cUtilMisc.MensajeAlert(New cCIBException(pCCom.GetWord("¬No se encuentra o no existe el esquema XML", Nothing)), pCCom, String.Empty, cApunteGen.eTiposDeAlert.Success, Page, "MyBody")
+                cUtilMisc.MensajeAlert(New cCIBException(pCCom.GetWord("¬No se encuentra o no existe el esquema XML", Nothing)), pCCom, String.Empty, cApunteGen.eTiposDeAlert.Err, Page, "MyBody")
                 Exit Sub
             End If
 
@@ -932,9 +932,10 @@ Partial Public Class WUCCabeceraPrincipal3
             di.Create()
             cEsquemaXMLGenerador.GenerarEsquemaXML_Completo(pCCom, sCarpeta, Nothing)
 
-            Dim zip As New Ionic.Zip.ZipFile()
-            zip.AddDirectory(sCarpeta)
-            zip.Save(sFichero)
+            Using zip As New Ionic.Zip.ZipFile()
+                zip.AddDirectory(sCarpeta)
+                zip.Save(sFichero)
+            End Using
 
             ' Only the temporary folder is removed. The archive must remain for OpenFile to send
             ' it.
@@ -1532,9 +1533,9 @@ Partial Public Class WUCCabeceraPrincipal3
                             span_titcont2.Attributes("onclick") = "javascript:SeleccionarItemXMgP(" & cUtilCadena.Str2JavascriptParametro(oNodo.Clave, "'") & ")"
                         End If
 
-                        span_titcont2.Attributes("class") = "link"
+                        If oNodo.Seleccionable Then span_titcont2.Attributes("class") = "link"
                         span_titcont2.InnerText = oNodo.Texto
-                        span_titcont2.Attributes("onclick") = "javascript:SeleccionarItemXMgP(" & cUtilCadena.Str2JavascriptParametro(oNodo.Clave, "'") & ")"
+                        If oNodo.Seleccionable Then span_titcont2.Attributes("onclick") = "javascript:SeleccionarItemXMgP(" & cUtilCadena.Str2JavascriptParametro(oNodo.Clave, "'") & ")"
                         CPTitulo.Controls.Add(span_titcont2)
                     End If
                 Next

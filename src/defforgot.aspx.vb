@@ -67,7 +67,7 @@ Partial Class defforgot
                 Dim Mensaje As String = pCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado", Nothing)
                 cUtilMisc.MensajeRedirect(Mensaje, Response, Session, "", True, 0, False)
             Catch ex As Exception
-                Dim Mensaje As String = pCom.GetWord("Error:Acceso no permitido", Nothing)
+                Dim Mensaje As String = "Error:Acceso no permitido"
                 cUtilMisc.MensajeRedirect(Mensaje, Response, Session, "", True, 0, False)
             End Try
         End If
@@ -76,7 +76,7 @@ Partial Class defforgot
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
         Session.Add("Default_Login", PAux)
-        cUtilMisc.SalirDeLaPagina(PAux.pb_Com, Session)
+        cUtilMisc.SalirDeLaPagina(PAux?.pb_Com, Session)
     End Sub
     Public Sub Setconfiguracion()
         Dim config() As String
@@ -99,6 +99,7 @@ Partial Class defforgot
     End Sub
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonAceptarLogin.Click
+        If Not pEsVisible Then Exit Sub
 
         If IsNull(TextBoxEmail.Text) Then
             MensajeError("¬Falta el dato solicitado ")

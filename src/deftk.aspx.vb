@@ -136,7 +136,7 @@ Partial Public Class deftk
 
     Public Sub ErrorRedirect(ByVal mensaje As String)
         Dim ex = New cCIBException(mensaje)
-        Application.Set("UltimaExcepcion", ex)
+        Session("UltimaExcepcion") = ex
         ' Response.Redirect ends the response, so code after an ErrorRedirect call does not run.
         Response.Redirect("./WFInfo.aspx?exception=1")
     End Sub

@@ -109,6 +109,9 @@ Public Class AdministracionTests
         Assert.Contains("TXT__CONFIG_CULTURA", N.Cuerpo)
         Assert.Contains("TXT__CONFIG_FIRMA_CORREO", N.Cuerpo)
         Assert.DoesNotContain("CONFIG_NOMBRE_DE_APLICACION", N.Cuerpo)
+        N.Post("WFConfigVisib.aspx?usr=1002", Campos(N, New Dictionary(Of String, String) From {{"LBOpciones", "Opciones"}}))
+        N.Post("WFConfigVisib.aspx?usr=1002", Campos(N, New Dictionary(Of String, String) From {{"TxtNuevaOpcion", "OPCION_DE_PEPE"}, {"BtnAniadirOpcion", "Añadir opción"}}))
+        Assert.True(New _Comunes.cSelect_(NuevoComunArea().BaseDatos, "SELECT 1 FROM sys_opciones WHERE nombre = 'OPCION_DE_PEPE'").EOF)
         N.Get("WFConfigVisib.aspx?usr=1001")
         Assert.Equal(302, N.Status)
     End Sub

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Web
 Imports System.Web.Hosting
+Imports System.Web.SessionState
 Imports System.Web.UI
 Imports _Apunte
 
@@ -61,9 +62,9 @@ Public Class DirectorioTests
         End Function
     End Class
 
-    Private Shared Function Pagina(Optional ByVal Cabeceras As Dictionary(Of String, String) = Nothing, Optional ByVal Formulario As String = "") As Page
+    Private Shared Function Pagina(Optional ByVal Cabeceras As Dictionary(Of String, String) = Nothing, Optional ByVal Formulario As String = "", Optional ByVal P As Page = Nothing) As Page
         HttpContext.Current = Nothing
-        Dim P As New Page
+        If P Is Nothing Then P = New Page
         HttpContext.Current = New HttpContext(New Peticion(If(Cabeceras, New Dictionary(Of String, String)), Formulario))
         GetType(Page).GetField("_context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(P, HttpContext.Current)
         GetType(Page).GetField("_request", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(P, HttpContext.Current.Request)
@@ -101,6 +102,19 @@ Public Class DirectorioTests
         Assert.True(Bueno.ValidarUsuario("john", "ldapjohn", M, MU, MT), MT)
         Assert.False(Bueno.ValidarUsuario("john", "ldappepe", M, MU, MT))
         Assert.False(New cUtilLoginLDAP2().InicializarParametros("", M))
+    End Sub
+
+    <Fact>
+    Public Sub Alias_LaCabeceraDelProxyGanaAlCampoDelFormulario()
+        Dim P = CType(Pagina(New Dictionary(Of String, String) From {{"iv-user", "pepe"}}, "iv-user=admin", New _Default), _Default)
+        SessionStateUtility.AddHttpSessionStateToContext(HttpContext.Current, New HttpSessionStateContainer("s", New SessionStateItemCollection, New HttpStaticObjectsCollection, 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
+        Dim Com = NuevoComunArea()
+        GetType(_Default).GetField("PAux", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(P, New cDefaultAux_ With {.pb_Com = Com, .Log = New cLogin(Com, P.Request)})
+        Dim M As String = ""
+        ' The page keeps its own context; without a current one the configuration is the tests' own.
+        HttpContext.Current = Nothing
+        Assert.True(P.ValidacionXAliasDORNETEC(M, False), M)
+        Assert.Equal(1002, CType(P.Session("VariablesGlobales"), cComunArea).MiDNI)
     End Sub
 
     <Fact>

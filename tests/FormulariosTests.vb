@@ -31,6 +31,8 @@ Public Class FormulariosTests
         Assert.Contains("window.close();", N.Cuerpo)
         N.Get("WFFormulario.aspx?form=NoExiste&id=1")
         Assert.Contains("id=""DivFormulario"" class="" PWFondo """, N.Cuerpo)
+        N.Get("WFFormulario.aspx?form=Actividad&id=abc&cab=1")
+        Assert.Matches("onload=""alert\(", N.Cuerpo)
     End Sub
 
     Private Shared Function Agenda(ByVal Id As Integer, ByVal Columna As String) As Object

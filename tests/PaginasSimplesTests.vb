@@ -8,6 +8,7 @@ Public Class PaginasSimplesTests
         Assert.Equal(200, N.Status)
         Assert.Contains("onload=""location.href=&#39;./WFVacia.aspx&#39;;""", Html)
         Assert.Matches("id=""DivCapaRecarga""[^>]*display:block", Html)
+        Assert.DoesNotContain("onload", N.Get("WFRedirect.aspx?url=http://example.com/"))
     End Sub
 
     <Fact>

@@ -109,6 +109,20 @@ Public Class PasswordTests
     End Sub
 
     <Fact>
+    Public Sub PaginasDePassword_SinEstadoDeEntrada_VanAWFInfo()
+        For Each Pagina In {"DefaultNew.aspx", "defforgot.aspx"}
+            Dim Con = PasarPorLaEntrada()
+            Con.Get(Pagina)
+            ' The same page posted back after the session is gone.
+            Dim Sin As New Navegador With {.Cuerpo = Con.Cuerpo}
+            Sin.Post(Pagina, New Dictionary(Of String, String) From {{"ButtonAceptarLogin", "Aceptar"}})
+            Assert.EndsWith("/WFInfo.aspx", Sin.Location)
+            Sin.Get(Pagina)
+            Assert.EndsWith("/WFInfo.aspx", Sin.Location)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Complejidad_YReglasDeLaPasswordNueva()
         Assert.Equal(cLogin.eComplejidadPassword.Ninguna, cLogin.NivelComplejidadPassword(""))
         Assert.Equal(cLogin.eComplejidadPassword.Baja, cLogin.NivelComplejidadPassword("abcdefgh"))

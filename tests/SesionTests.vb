@@ -9,6 +9,12 @@ Public Class SesionTests
         Assert.Equal(200, N.Status)
         Assert.Matches("id=""MiRespuesta"">OK<", N.Cuerpo)
         Assert.Matches("^[0-9a-f]{32}$", N.Cabeceras("defwscontrol_value1"))
+        ' The proxy's header wins over a posted field of the same name.
+        Dim Campo As New Navegador
+        Campo.Post("DefWSControl.aspx?devhtype=movil", New Dictionary(Of String, String) From {{"iv-user", "admin"}}, New Dictionary(Of String, String) From {{"iv-user", "pepe"}})
+        Assert.Matches("id=""MiRespuesta"">OK<", Campo.Cuerpo)
+        Campo.Get("WFErr.aspx")
+        Assert.Equal(302, Campo.Status)
     End Sub
 
     <Fact>
@@ -22,9 +28,12 @@ Public Class SesionTests
     <Fact>
     Public Sub DefWSControl_SinAlias_VaAWFVaciaYWFInfoMuestraLaExcepcionUnaVez()
         Dim N As New Navegador
-        N.Get("DefWSControl.aspx?devhtype=movil")
+        N.Get("DefWSControl.aspx?devhtype=movil&pruebasalias=admin")
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
+        Dim Otro As New Navegador
+        Otro.Get("WFInfo.aspx?exception=1")
+        Assert.DoesNotContain("No se ha podido identificar", Otro.Texto)
         N.Get("WFInfo.aspx?exception=1")
         Assert.Contains("Mensaje: No se ha podido identificar al usuario entrante", N.Texto)
         N.Get("WFInfo.aspx?exception=1")

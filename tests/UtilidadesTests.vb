@@ -43,6 +43,12 @@ Public Class UtilidadesTests
             Next
         End Using
 
+        Dim Fichero = Path.GetTempFileName()
+        File.WriteAllText(Fichero, "local")
+        Call New Navegador().Get("SubirficheroaBBDD.aspx?url=" & Uri.EscapeDataString(New Uri(Fichero).AbsoluteUri) & "&tabla=documentos&colF=fichero&colN=nombre&fich=local.txt&condCol=id&condVal=1")
+        Assert.Equal("f5.bin", New cSelect_(Bd, "SELECT nombre FROM documentos WHERE id = @id", "@id", 1).Campo(0))
+        File.Delete(Fichero)
+
         Dim Nombre = Guid.NewGuid.ToString("N")
         Dim Sin As New Navegador
         Sin.Get("SubirficheroaBBDD.aspx?tabla=documentos&colF=fichero&colN=nombre&fich=" & Nombre & "&condCol=id&condVal=1")
