@@ -6,7 +6,7 @@ Imports System.Web.UI
 Imports _Apunte
 
 ''' <summary>
-''' J10, J11: the directory and identity sign-in classes that Default.aspx calls for each mode, against the
+''' J8, J10, J11: the header, directory and identity sign-in that Default.aspx calls for each mode, against the
 ''' slapd directory and the sign-in services stand-in started by start.sh (people pepe, john, admin, luis).
 ''' </summary>
 Public Class DirectorioTests

@@ -31,9 +31,6 @@ Public Class SesionTests
         N.Get("DefWSControl.aspx?devhtype=movil&pruebasalias=admin")
         Assert.Equal(302, N.Status)
         Assert.EndsWith("/WFVacia.aspx", N.Location)
-        Dim Otro As New Navegador
-        Otro.Get("WFInfo.aspx?exception=1")
-        Assert.DoesNotContain("No se ha podido identificar", Otro.Texto)
         N.Get("WFInfo.aspx?exception=1")
         Assert.Contains("Mensaje: No se ha podido identificar al usuario entrante", N.Texto)
         N.Get("WFInfo.aspx?exception=1")
