@@ -174,15 +174,15 @@ Partial Public Class _Default
 
         PresentacionPagina()
 
-        Dim TipoVal2 As String
-        TipoVal2 = ConfigurationManager.AppSettings.Item("config_tipo_acceso")
+        Dim TipoValConfig As String
+        TipoValConfig = ConfigurationManager.AppSettings.Item("config_tipo_acceso")
 
-        If TipoVal2 Is Nothing Then
+        If TipoValConfig Is Nothing Then
             TipoVal = CCom.EstablecerTipoVal()
             MostarPantallaDeLogin = CCom.MostarPantallaDeLogin(LugarAccesoVariable)
 
         Else
-            TipoVal = TipoVal2
+            TipoVal = TipoValConfig
         End If
 
         If LugarAccesoVariable Then
@@ -420,7 +420,7 @@ Partial Public Class _Default
     ''' <summary>
     ''' Evento que salta al validar el Captcha en el servidor
     ''' </summary>
-    Protected Sub Button1_Click(sender As Object, e As System.EventArgs) Handles ButtonAceptarLogin.Click
+    Protected Sub ButtonAceptarLogin_Click(sender As Object, e As System.EventArgs) Handles ButtonAceptarLogin.Click
         Dim Valido As Boolean
         Dim Mensaje As String
 
@@ -492,33 +492,33 @@ Partial Public Class _Default
     End Sub
 
     Private Sub CargaInicial(Optional ByVal aKey As String = Nothing, Optional ByVal OmitCryp As Boolean = False, Optional ByVal Verbose As Boolean = False)
-        Dim MS As String
+        Dim MensajeError As String
 
-        Dim Result2 As _Apunte.cComunArea = Nothing
+        Dim NuevoCom As _Apunte.cComunArea = Nothing
         Dim MiSesion As _Apunte.cComunArea
 
-        MS = String.Empty
+        MensajeError = String.Empty
 
         If PAux Is Nothing Then PAux = New cDefaultAux_
 
 
-        Result2 = cUtilMisc.Inicializar_ComunAreaYBD_(Request.PhysicalApplicationPath,
-                                                     ConfigurationManager.AppSettings, MS, aKey, Nothing, OmitCryp, Verbose)
+        NuevoCom = cUtilMisc.Inicializar_ComunAreaYBD_(Request.PhysicalApplicationPath,
+                                                     ConfigurationManager.AppSettings, MensajeError, aKey, Nothing, OmitCryp, Verbose)
 
 
         MiSesion = CType(Session("VariablesGlobales"), _Apunte.cComunArea)
 
         If EsPosibleUsarUnaSesionReciclada(MiSesion) Then
             ReciclarSesionAbierta = True
-            Result2 = MiSesion
+            NuevoCom = MiSesion
         End If
 
-        If Result2 Is Nothing Then
-            MensajeRedirect("Error al inicializar los parámetros de conexión." & MS, Response, Session, "", True, 0, False)
+        If NuevoCom Is Nothing Then
+            MensajeRedirect("Error al inicializar los parámetros de conexión." & MensajeError, Response, Session, "", True, 0, False)
             Response.End()
         End If
 
-        PAux.pb_Com = Result2
+        PAux.pb_Com = NuevoCom
         PAux.Log = New _Apunte.cLogin(CCom, Request)
 
         If ReciclarSesionAbierta Then
@@ -589,14 +589,14 @@ Partial Public Class _Default
     ''' Comprueba si ASPX_CAPTCHA esta habilitado, para establecer el oCaptcha
     ''' </summary>
     Public Sub HabilitarCaptcha()
-        Dim Val As String
+        Dim ConfigCaptcha As String
         Dim Valores() As String
         Try
             If CCom.Habilitado("ASPX_CAPTCHA") = True And LugarAccesoVariable = False Then
 
-                Val = CCom.Get_ConfigValue2String("ASPX_CAPTCHA", "123456|5|alphabetic").Trim()
+                ConfigCaptcha = CCom.Get_ConfigValue2String("ASPX_CAPTCHA", "123456|5|alphabetic").Trim()
 
-                Valores = Val.Split("|"c)
+                Valores = ConfigCaptcha.Split("|"c)
 
                 Select Case Valores.Length
                     Case 0
@@ -694,7 +694,7 @@ Partial Public Class _Default
                 Dim Contador As Integer = 0
 
                 Dim MiRadioButton As HtmlInputRadioButton
-                Dim Label As WebControls.Literal
+                Dim Etiqueta As WebControls.Literal
                 Dim ElementosContenedor As HtmlGenericControl
 
                 For Each DictAux2 In CType(DictAux.Value, SortedList)
@@ -704,9 +704,9 @@ Partial Public Class _Default
 
                     OpcionesDeBD.Controls.Add(ElementosContenedor)
                     MiRadioButton = New HtmlInputRadioButton
-                    Label = New WebControls.Literal()
+                    Etiqueta = New WebControls.Literal()
                     ElementosContenedor.Controls.Add(MiRadioButton)
-                    ElementosContenedor.Controls.Add(Label)
+                    ElementosContenedor.Controls.Add(Etiqueta)
 
 
                     MiRadioButton.Name = "SeletorDeBaseDeDatos"
@@ -726,7 +726,7 @@ Partial Public Class _Default
 
                     MiRadioButton.ID = DictAux2.Key.ToString.Replace(".", "___").Replace("-", "__")
 
-                    Label.Text = CStr(" " & DictAux2.Value)
+                    Etiqueta.Text = CStr(" " & DictAux2.Value)
 
 
                     ElementosContenedor.Attributes("onclick") = "document.getElementById('" + MiRadioButton.ID + "').checked = true;"
@@ -1178,7 +1178,7 @@ Partial Public Class _Default
 
             Select Case Tipo
                 Case "ASPX_DEFLDAP"
-                    ELDAP = New cutilLoginLDAP0
+                    ELDAP = New cUtilLoginLDAP0
                 Case "ASPX_DEFLDAP2"
                     ELDAP = New cUtilLoginLDAP2
                 Case "ASPX_DEFLDAP3"
@@ -1257,7 +1257,7 @@ Partial Public Class _Default
             Dim SQLX As String = "DECLARE @CONTRATO AS INT; SET @CONTRATO=(SELECT TOP 1 CONTRATO FROM VIEW_MASTER WHERE ALIAS ='" + AuxUsername.Replace("'", "''").Trim + "'); SELECT ISNULL(dbo.PRER_ESEXTERNO(@CONTRATO),1);"
             Dim MiSelect As New _Comunes.cSelect_(CCom.BaseDatos, SQLX)
             If Not MiSelect.EOF Then
-                Contrato_EsExterno = CBool(MiSelect.CampoBoolSiExiste(0, True))
+                Contrato_EsExterno = MiSelect.CampoBoolSiExiste(0, True)
             End If
 
 
@@ -1719,7 +1719,7 @@ Partial Public Class _Default
             If aComSesionParaReciclar Is Nothing Then Return False
             If aComSesionParaReciclar.MiEmpleadoObject Is Nothing Then Return False
 
-            LugarAccesoVariable = Not (Not CBool(IIf(Request.QueryString("lugaraccesovariable") Is Nothing, False, True)) OrElse CBool(aComSesionParaReciclar.Habilitado("ASPX_LUGARACCESOVARIABLE")) = False)
+            LugarAccesoVariable = Not (Not CBool(IIf(Request.QueryString("lugaraccesovariable") Is Nothing, False, True)) OrElse aComSesionParaReciclar.Habilitado("ASPX_LUGARACCESOVARIABLE") = False)
 
             If LugarAccesoVariable = True Then Return False
             If aComSesionParaReciclar.BaseDatos Is Nothing Then Return False
@@ -1729,20 +1729,20 @@ Partial Public Class _Default
 
             If aComSesionParaReciclar.Habilitado("ASPX_KEEPCURRENTSESSION") = False Then Return False
 
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFALIASNVMODE")) Then Return False
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFALIASNVMODE") Then Return False
 
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFALIAS")) Then Return False
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFALIAS") Then Return False
 
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFANAVWIN")) Then Return False 'Por la ThreadAbortException
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFANAVWIN_S")) Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFANAVWIN") Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFANAVWIN_S") Then Return False 'Por la ThreadAbortException
 
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFMEDIATALDAP")) Then Return False  'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFMEDIATALDAP") Then Return False  'Por la ThreadAbortException
 
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFSALUDMADRIDLDAP")) Then Return False 'Por la ThreadAbortException
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFLCALRETIA")) Then Return False 'Por la ThreadAbortException
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFCUSTOM")) Then Return False 'Por la ThreadAbortException
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFISBAN_GARNOVO")) Then Return False 'Por la ThreadAbortException
-            If CBool(aComSesionParaReciclar.Habilitado("ASPX_DEFSYSPROCESSREE")) Then Return False
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFSALUDMADRIDLDAP") Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFLCALRETIA") Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFCUSTOM") Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFISBAN_GARNOVO") Then Return False 'Por la ThreadAbortException
+            If aComSesionParaReciclar.Habilitado("ASPX_DEFSYSPROCESSREE") Then Return False
 
             Return True
         End Get
@@ -1942,17 +1942,17 @@ Partial Public Class _Default
         Try
             Dim ConfigUFLDAP As String
             ConfigUFLDAP = CCom.Get_ConfigValue2("ASPX_DEFUFLDAP")
-            Dim Navegador As String
+            Dim IpCliente As String
             Dim ef As Boolean = False
-            Dim EF2 As New cUFLogin
+            Dim MiUFLogin As New cUFLogin
 
-            EF2.InicializaParametros(Me, ConfigUFLDAP)
+            MiUFLogin.InicializaParametros(Me, ConfigUFLDAP)
 
             Dim User As String
             User = Request.Form("user")
             Dim Ticket As String
             Ticket = Request.Form("ticket")
-            Navegador = Request.UserHostAddress
+            IpCliente = Request.UserHostAddress
 
 
             If User = "" Or User Is Nothing Then
@@ -1963,18 +1963,18 @@ Partial Public Class _Default
             Else
 
 
-                If EF2.Logon(Me, Ticket, Nothing, EF2.Acronimo, Navegador) Then
-                    If EF2.Ok Then
+                If MiUFLogin.Logon(Me, Ticket, Nothing, MiUFLogin.Acronimo, IpCliente) Then
+                    If MiUFLogin.Ok Then
                         'Este es el usuario que me envían.
-                        Dim Usotel As New cUsuario(BD)
+                        Dim Us As New cUsuario(BD)
 
-                        If Usotel.LoadXAlias(User) Then
+                        If Us.LoadXAlias(User) Then
 
-                            If PAux.Log.ValidarLogin_XDNI(Usotel.DNI, Usotel.Password, "PLANWEB", String.Empty, "PLANWEB.login.XUFLDAP:" + EF2.ResultadoLogon, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
+                            If PAux.Log.ValidarLogin_XDNI(Us.DNI, Us.Password, "PLANWEB", String.Empty, "PLANWEB.login.XUFLDAP:" + MiUFLogin.ResultadoLogon, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
                                 Me.Session.Add("VariablesGlobales", CCom)
 
                                 Dim Login As New _Apunte.cLogin(CCom, Request)
-                                CCom.BuscarDatosGenerales_ConPersonalId_(Usotel.DNI)
+                                CCom.BuscarDatosGenerales_ConPersonalId_(Us.DNI)
                                 CCom.CargarConfiguracionYVisibilidades(System.Configuration.ConfigurationManager.AppSettings, False)
                             Else
                                 Return False
@@ -1992,14 +1992,14 @@ Partial Public Class _Default
                             Return False
                         End If
                     Else
-                        Mensaje &= CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + EF2.ResultadoLogon + ". " & IIf(Info, EF2.ErrMsg, "")
-                        CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFUFLDAP:", User, Mensaje + "(" + EF2.ErrMsg + ") ASPX_DEFUFLDAP User=" + User, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
+                        Mensaje &= CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + MiUFLogin.ResultadoLogon + ". " & IIf(Info, MiUFLogin.ErrMsg, "")
+                        CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFUFLDAP:", User, Mensaje + "(" + MiUFLogin.ErrMsg + ") ASPX_DEFUFLDAP User=" + User, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
 
                         Return False
                     End If
                 Else
-                    Mensaje &= IIf(Info, CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + EF2.ErrMsg, EF2.ExcepcionTxt)
-                    CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFUFLDAP", User, Mensaje + "(" + EF2.ErrMsg + ") ASPX_DEFUFLDAP User=" + User, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
+                    Mensaje &= IIf(Info, CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + MiUFLogin.ErrMsg, MiUFLogin.ExcepcionTxt)
+                    CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ASPX_DEFUFLDAP", User, Mensaje + "(" + MiUFLogin.ErrMsg + ") ASPX_DEFUFLDAP User=" + User, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
 
                     Return False
                 End If
@@ -2022,13 +2022,13 @@ Partial Public Class _Default
         Try
             Dim ConfigUFLDAP As String
             ConfigUFLDAP = CCom.Get_ConfigValue2("ASPX_DEFUFLDAP")
-            Dim Navegador As String
+            Dim IpCliente As String
             Dim ef As Boolean = False
-            Dim EF2 As New cUFLogin
+            Dim MiUFLogin As New cUFLogin
 
-            EF2.InicializaParametros(Me, ConfigUFLDAP)
+            MiUFLogin.InicializaParametros(Me, ConfigUFLDAP)
 
-            Navegador = Request.UserHostAddress
+            IpCliente = Request.UserHostAddress
             Dim Usertext As String = Me.VTextBoxUser.Text.Trim()
 
             CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2", Usertext, "ValidacionXUFLDAP2", cUtilLogin.eFormatoTraza.Ninguno), "LOGIN", "", "")
@@ -2040,18 +2040,18 @@ Partial Public Class _Default
             Else
 
 
-                If EF2.Logon2(Me, Usertext, Me.TextBoxPass, EF2.Servidor, Navegador) Then
-                    If EF2.Ok Then
+                If MiUFLogin.Logon2(Me, Usertext, Me.TextBoxPass, MiUFLogin.Servidor, IpCliente) Then
+                    If MiUFLogin.Ok Then
                         'Este es el usuario que me envían.
-                        Dim Usotel As New cUsuario(BD)
+                        Dim Us As New cUsuario(BD)
 
-                        If Usotel.LoadXAlias(Usertext) Then
+                        If Us.LoadXAlias(Usertext) Then
 
-                            If PAux.Log.ValidarLogin_XDNI(Usotel.DNI, Usotel.Password, "PLANWEB", String.Empty, "XUFLDAP2:" + EF2.ResultadoLogon, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
+                            If PAux.Log.ValidarLogin_XDNI(Us.DNI, Us.Password, "PLANWEB", String.Empty, "XUFLDAP2:" + MiUFLogin.ResultadoLogon, False, True, Mensaje, "ASPX_DEFUFLDAP") Then
                                 Me.Session.Add("VariablesGlobales", CCom)
 
                                 Dim Login As New _Apunte.cLogin(CCom, Request)
-                                CCom.BuscarDatosGenerales_ConPersonalId_(Usotel.DNI)
+                                CCom.BuscarDatosGenerales_ConPersonalId_(Us.DNI)
                                 CCom.CargarConfiguracionYVisibilidades(System.Configuration.ConfigurationManager.AppSettings, False)
                                 CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2", Usertext, pGetNameInLoginOK(CCom), cUtilLogin.eFormatoTraza.Ninguno), "LOGINOK", "", "")
                                 IniciarAplicacion()
@@ -2076,15 +2076,15 @@ Partial Public Class _Default
                             Return False
                         End If
                     Else
-                        Mensaje &= CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + EF2.ResultadoLogon + ". " & IIf(Info, EF2.ErrMsg, "")
-                        CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2:", Usertext, Mensaje + "(" + EF2.ErrMsg + ") ValidacionXUFLDAP2 Alias:" + Usertext, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
+                        Mensaje &= CCom.GetWord("¬Error de validación por LDAP. El usuario no existe", Nothing) + " " + MiUFLogin.ResultadoLogon + ". " & IIf(Info, MiUFLogin.ErrMsg, "")
+                        CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2:", Usertext, Mensaje + "(" + MiUFLogin.ErrMsg + ") ValidacionXUFLDAP2 Alias:" + Usertext, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
 
 
                         Return False
                     End If
                 Else
-                    Mensaje &= IIf(Info, CCom.GetWord("¬Validación por LDAP. El usuario no tiene acceso a la aplicación", Nothing) + " " + EF2.ErrMsg, EF2.ExcepcionTxt)
-                    CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2", Usertext, Mensaje + "(" + EF2.ErrMsg + ") ValidacionXUFLDAP2 Alias:" + Usertext, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
+                    Mensaje &= IIf(Info, CCom.GetWord("¬Validación por LDAP. El usuario no tiene acceso a la aplicación", Nothing) + " " + MiUFLogin.ErrMsg, MiUFLogin.ExcepcionTxt)
+                    CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXUFLDAP2", Usertext, Mensaje + "(" + MiUFLogin.ErrMsg + ") ValidacionXUFLDAP2 Alias:" + Usertext, cUtilLogin.eFormatoTraza.Ninguno), "LOGINERR", "", "")
 
                     Return False
                 End If
@@ -2105,9 +2105,7 @@ Partial Public Class _Default
 
     Public Function ValidarSiPasswordProvisionalCaducada(ByRef Mensaje As String, ByVal Us As _Apunte.cUsuario) As Boolean
 
-        Dim Valor As Boolean = False
-
-        Return Valor
+        Return False
 
     End Function
     Public Function ValidarUsuarioPorDefecto(ByRef Mensaje As String) As Boolean
@@ -2504,18 +2502,18 @@ Partial Public Class _Default
 
         If ConToken Then
 
-            If Not cUtilCadena.IsNull(CType(PAux.pToken, _Apunte.cToken).Contrato) Then
-                If CType(PAux.pToken, _Apunte.cToken).Contrato <> CCom.MiContratoId.ToString Then
+            If Not cUtilCadena.IsNull(PAux.pToken.Contrato) Then
+                If PAux.pToken.Contrato <> CCom.MiContratoId.ToString Then
                     MensajeRedirect("¬TOKENCONTROL Acceso no permitido", Response, Session, "Default.aspx", True, 0, True)
                 End If
             End If
-            CCom.MiToken = CType(PAux.pToken, _Apunte.cToken).ClaveToken
-            CType(PAux.pToken, _Apunte.cClaseBaseConCCom).MiCom = CCom
-            If CType(PAux.pToken, _Apunte.cClaseBaseConBd).BaseDatos.Estado <> ConnectionState.Open Then CType(PAux.pToken, _Apunte.cClaseBaseConBd).BaseDatos.ReAbrir()
-            CType(PAux.pToken, _Apunte.cToken).SetUsoToken()
+            CCom.MiToken = PAux.pToken.ClaveToken
+            PAux.pToken.MiCom = CCom
+            If PAux.pToken.BaseDatos.Estado <> ConnectionState.Open Then PAux.pToken.BaseDatos.ReAbrir()
+            PAux.pToken.SetUsoToken()
 
 
-            CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXToken:" + CType(PAux.pToken, _Apunte.cToken).ClaveToken, CCom.MiEmpleadoObject.NbAlias, MensajeUser1, cUtilLogin.eFormatoTraza.Ninguno), "LOGINOK", "", "")
+            CCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "ValidacionXToken:" + PAux.pToken.ClaveToken, CCom.MiEmpleadoObject.NbAlias, MensajeUser1, cUtilLogin.eFormatoTraza.Ninguno), "LOGINOK", "", "")
 
             If PAux.pToken.EjecutarAccionToken(MensajeUser1, Me) Then
                 Exit Sub
@@ -2589,11 +2587,11 @@ Partial Public Class _Default
 
 
         Try
-            Dim Scaux As String
-            Scaux = aCom.MiEmpleadoObject.NombreCompleto
+            Dim NombreCompleto As String
+            NombreCompleto = aCom.MiEmpleadoObject.NombreCompleto
 
 
-            Return CStr(IIf(cUtilCadena.IsNull(Scaux), "OK", Scaux))
+            Return CStr(IIf(cUtilCadena.IsNull(NombreCompleto), "OK", NombreCompleto))
 
         Catch ex As Exception
             Return "OK"

@@ -25,12 +25,12 @@ Namespace _Apunte
         End Sub
 
         ''' <summary>El servicio responde "OK|usuario" o "ERROR|mensaje"; Ok si el ticket es del usuario del formulario (user).</summary>
-        Public Function Logon(ByVal Pagina As Page, ByVal Ticket As String, ByVal Datos As Object, ByVal Acronimo As String, ByVal Navegador As String) As Boolean
+        Public Function Logon(ByVal Pagina As Page, ByVal Ticket As String, ByVal Datos As Object, ByVal Acronimo As String, ByVal IpCliente As String) As Boolean
             Try
                 Dim Respuesta() As String
                 Using C As New WebClient
                     Respuesta = Text.Encoding.UTF8.GetString(C.UploadValues(pUrl, New NameValueCollection From {
-                        {"ticket", If(Ticket, "")}, {"acronimo", Acronimo}, {"ip", Navegador}})).Split("|"c)
+                        {"ticket", If(Ticket, "")}, {"acronimo", Acronimo}, {"ip", IpCliente}})).Split("|"c)
                 End Using
                 _ResultadoLogon = Respuesta(0).Trim
                 _ErrMsg = If(Respuesta.Length > 1, Respuesta(1).Trim, String.Empty)
@@ -43,7 +43,7 @@ Namespace _Apunte
             End Try
         End Function
 
-        Public Function Logon2(ByVal Pagina As Page, ByVal Usuario As String, ByVal Password As String, ByVal Servidor As String, ByVal Navegador As String) As Boolean
+        Public Function Logon2(ByVal Pagina As Page, ByVal Usuario As String, ByVal Password As String, ByVal Servidor As String, ByVal IpCliente As String) As Boolean
             Try
                 Dim LDAP As New cUtilLoginLDAP2
                 Dim Mensaje As String = String.Empty, MensajeUsuario As String = String.Empty
