@@ -32,8 +32,7 @@ Partial Public Class DefaultNew
     Public FormatoDeTraza As cUtilLogin.eFormatoTraza
     '..F20170927 
 #End Region
-    Public _
-  ReadOnly Property pCom() As _Apunte.cComunArea
+    Public ReadOnly Property pCom() As _Apunte.cComunArea
         Get
             Return PAux.pb_Com
         End Get
@@ -223,7 +222,7 @@ Partial Public Class DefaultNew
             TipoVal = System.Configuration.ConfigurationManager.AppSettings("config_tipo_acceso")
             If cUtilCadena.IsNull(TipoVal) Then
                 If Not PAux.pToken Is Nothing Then
-                    If (CType(PAux.pToken, _Apunte.cToken).Autenticar = cToken.TiposDeAutenticacion.TokenJusifiedBySSOinMemory) AndAlso pCom.Habilitado("ASPX_DEFAULT_PLAN_ALIAS") Then
+                    If (PAux.pToken.Autenticar = cToken.TiposDeAutenticacion.TokenJusifiedBySSOinMemory) AndAlso pCom.Habilitado("ASPX_DEFAULT_PLAN_ALIAS") Then
                         TipoVal = "ASPX_DEFAULT_PLAN_ALIAS"
                         ComprobarPermisoDeAcceso = True
                         Exit Function
@@ -253,12 +252,11 @@ Partial Public Class DefaultNew
         End Try
     End Function
 
-    Protected Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonAceptarLogin.Click
-        Dim resu As Boolean
+    Protected Sub ButtonAceptarLogin_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonAceptarLogin.Click
         ' A page that is not shown, e.g. with no login state, or a failure in CustomValidatorU
         ' (length or characters) stops the change here.
         If Not pEsVisible OrElse Page.IsValid = False Then Exit Sub
-        resu = DarDeAltaPassword_pre()
+        DarDeAltaPassword_pre()
 
     End Sub
 
@@ -408,8 +406,8 @@ Partial Public Class DefaultNew
             'validación de password OK
             'en este punto se ha cambiado el password
             If Not PAux.pToken Is Nothing Then
-                If CType(PAux.pToken, cToken).Autenticar = cToken.TiposDeAutenticacion.TokenJusifiedBySSOinMemory Then
-                    CType(PAux.pToken, cToken).DeshabilitarToken()
+                If PAux.pToken.Autenticar = cToken.TiposDeAutenticacion.TokenJusifiedBySSOinMemory Then
+                    PAux.pToken.DeshabilitarToken()
                 End If
             End If
             pCom.Log(cUtilLogin.GeneraTrazaLogin___(Me, "AuxModificarPasswordPlan", DNIus, "ModificarPassword=OK", cUtilLogin.eFormatoTraza.POR_DEFECTO), "LOGINOK", DNIus, "")

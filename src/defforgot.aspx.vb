@@ -98,7 +98,7 @@ Partial Class defforgot
 
     End Sub
 
-    Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonAceptarLogin.Click
+    Protected Sub ButtonAceptarLogin_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonAceptarLogin.Click
         If Not pEsVisible Then Exit Sub
 
         If IsNull(TextBoxEmail.Text) Then
