@@ -282,8 +282,8 @@ Partial Class WFBusquedaForm
             If pAux.pBusquedas.Count = 1 Then
                 pAux.Busqueda = pAux.pBusquedas(1)
             End If
-            Dim H_Text As New HtmlControls.HtmlTable
-            H_Text.Style("width") = "100%"
+            Dim H_Tabla As New HtmlControls.HtmlTable
+            H_Tabla.Style("width") = "100%"
             For Each oBusqueda As cBusqueda In pAux.pBusquedas
                 Dim row As New HtmlControls.HtmlTableRow
                 row.ID = "Busqueda" & oBusqueda.Id
@@ -320,12 +320,12 @@ Partial Class WFBusquedaForm
                 H_Cel.Controls.Add(H_Link)
 
                 row.Cells.Add(H_Cel)
-                H_Text.Rows.Add(row)
+                H_Tabla.Rows.Add(row)
 
             Next oBusqueda
 
             Me.DivBusquedas.Controls.Clear()
-            Me.DivBusquedas.Controls.Add(H_Text)
+            Me.DivBusquedas.Controls.Add(H_Tabla)
 
         Catch ex As Exception
             LogExcepcionYAlert(Me, ex, cCom, "CargarBusquedas", Me.Page, "MyBody")

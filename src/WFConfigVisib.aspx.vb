@@ -48,7 +48,7 @@ Partial Public Class WFConfigVisib
             'prevenir nueva sesión
             If Not (Page.IsPostBack) Then
                 'Guardando StatePreventNewsession
-                infoprevent.Value = cCom.BaseDatos.ConnectionString.ToString.GetHashCode.ToString
+                infoprevent.Value = cCom.BaseDatos.ConnectionString.GetHashCode.ToString
             End If
 
 
@@ -107,7 +107,7 @@ Partial Public Class WFConfigVisib
     ''' </summary>
     Private Sub preventNewSession()
         If IsPostBack Then
-            If infoprevent.Value <> cCom.BaseDatos.ConnectionString.ToString.GetHashCode.ToString Then
+            If infoprevent.Value <> cCom.BaseDatos.ConnectionString.GetHashCode.ToString Then
                 MensajeRedirect(cCom.GetWord("¬Debido a un tiempo de inactividad la sesión ha caducado. Si quiere continuar deberá identificarse de nuevo", Nothing), Response, Session, "", True, 0, False)
             End If
         End If
@@ -161,7 +161,7 @@ Partial Public Class WFConfigVisib
         DynamicStyles.InnerHtml += "#" & BTActEstatic.ID & ":hover { background-image:url('" & cAppIco.UrlIcoXNombre("actualizar_valores_estaticos_hover.gif", cCom) & "'); } "
 
         ' The back link only navigates when a start page is configured.
-        Dim vpagina As String = CStr(cCom.Get_ConfigValue2("CONFIG_PAGINA_DE_INICIO"))
+        Dim vpagina As String = cCom.Get_ConfigValue2("CONFIG_PAGINA_DE_INICIO")
         If Not cUtilCadena.IsNull(vpagina) Then
             LinkVolver.Attributes("onclick") = "location.href='" & vpagina & "'"
         End If
@@ -646,8 +646,6 @@ Partial Public Class WFConfigVisib
             ' and later must pass the responsive check. Every other version falls through to the
             ' zip export.
             If (cCom.MiEsquemaXML.Version = cSys_EsquemaXMLBase.eVersionEsquemaXML.V1) Then
-                'Part A
-                '=========
                 cCom.GenerarEsquemaXMLV1()
 
                 sMensajeAlert(cCom.GetWord("¬Se ha actualizado el esquema XML", Nothing) & " V1 ", String.Empty, cApunteGen.eTiposDeAlert.TipoInformacion, Page, "MyBody")
@@ -662,8 +660,6 @@ Partial Public Class WFConfigVisib
             End If
 
 
-            'Part B
-            '=========
             Dim NombreCarpeta As String = cCom.SessionAppPath & "\TmpFiles\" & "SCM" & cUtilCadena.NormalizarCadenaParaNombreDeFichero(cCom.AppKey)
             Dim NombreZip As String = cCom.SessionAppPath & "\TmpFiles\" & "SCM" & cUtilCadena.NormalizarCadenaParaNombreDeFichero(cCom.AppKey) & ".GZ"
             ' Collapses a doubled separator. For example, "C:\App\" & "\TmpFiles\" becomes

@@ -13,8 +13,7 @@ Public Class WFDebug
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         MiCom = PrepararPagina_(Me, PreferenciasDeUsuario, True, Nothing, False)
         If MiCom.BaseDatos.debug Is Nothing Then
-            Dim descript = MiCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado")
-            MensajeRedirect(descript, Response, Session, "WFRepositorioForm.aspx", True, Nothing, False)
+            MensajeRedirect(MiCom.GetWord("¬El recurso al que intenta acceder no se encuentra o está deshabilitado"), Response, Session, "WFRepositorioForm.aspx", True, Nothing, False)
         End If
         WFDebug_Limpiar.Attributes("title") = MiCom.GetWord("¬Limpia la pantalla de logs antiguos y reinicia el log")
         WFDebug_Reanudar.Attributes("title") = MiCom.GetWord("¬Reanuda el Log donde se dejó")

@@ -586,8 +586,7 @@ Public Class WFFormulario
                 C.Parent.Controls.Remove(C)
                 Me.DivCapaModal.Controls.Clear()
                 Me.DivCapaModal.Controls.Add(C)
-                Dim sa As System.Web.UI.AttributeCollection = C.Attributes
-                sa("class") &= " PWpremodal "
+                C.Attributes("class") &= " PWpremodal "
 
                 ' A size given to the control is moved to the modal container, and the control
                 ' then fills it at 100%.

@@ -38,7 +38,7 @@ Public Class WFSelectorGeneral
     Protected BtCancelar As New WebControls.Button
     Protected DivBotones As New HtmlControls.HtmlGenericControl("div")
 
-    Protected AuxC As Integer = 0
+    Protected NumVentana As Integer = 0
 
     Protected DivResultados As HtmlControls.HtmlGenericControl
 
@@ -55,16 +55,16 @@ Public Class WFSelectorGeneral
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        If IsNumeric(Request.QueryString("C")) Then AuxC = CInt(Val(Request.QueryString("C")))
+        If IsNumeric(Request.QueryString("C")) Then NumVentana = CInt(Val(Request.QueryString("C")))
 
-        pAux.vSesionName = "WFSelectorGeneral" & AuxC
+        pAux.vSesionName = "WFSelectorGeneral" & NumVentana
 
         MyBody.Attributes("onload") = String.Empty
 
         pAux.pb_Com = cUtilMisc.PrepararPagina_(Me, PreferenciasDeUsuario, False, Nothing, False, False, False, 0, True)
 
 
-        If Not Page.IsPostBack Then infoprevent.Value = pAux.pb_Com.BaseDatos.ConnectionString.ToString.GetHashCode.ToString()
+        If Not Page.IsPostBack Then infoprevent.Value = pAux.pb_Com.BaseDatos.ConnectionString.GetHashCode.ToString()
 
 
         If Page.IsPostBack Then
@@ -72,7 +72,7 @@ Public Class WFSelectorGeneral
             If Not pAux.pb_Com.Habilitado("CONFIG_UTIL_SELECTOR_GENERAL") Then
                 OcultarAdicionalInfo()
             Else
-                If pAux.T > 3 And pAux.pb_Com.SUPERADMINISTRADOR Then
+                If pAux.PulsacionesRet > 3 And pAux.pb_Com.SUPERADMINISTRADOR Then
                     MostrarAdicionalInfo()
                 Else
                     OcultarAdicionalInfo()
@@ -80,31 +80,31 @@ Public Class WFSelectorGeneral
             End If
         Else
             OcultarAdicionalInfo()
-            pAux.T = 0
+            pAux.PulsacionesRet = 0
         End If
 
     End Sub
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
-        Session("WFSelectorGeneral" & AuxC) = pAux
+        Session("WFSelectorGeneral" & NumVentana) = pAux
         cUtilMisc.SalirDeLaPagina(pAux.pb_Com, Session)
     End Sub
 
     Private Sub preventNewSession()
-        If IsPostBack AndAlso infoprevent.Value <> pAux.pb_Com.BaseDatos.ConnectionString.ToString.GetHashCode.ToString() Then
+        If IsPostBack AndAlso infoprevent.Value <> pAux.pb_Com.BaseDatos.ConnectionString.GetHashCode.ToString() Then
             cUtilMisc.MensajeRedirect(pAux.pb_Com.GetWord("¬Debido a un tiempo de inactividad la sesión ha caducado. Si quiere continuar deberá identificarse de nuevo", Nothing), Response, Session, "", True, 0, False)
         End If
     End Sub
 
     Private Sub RecuperarDatosTrasPostback()
         Dim pAuxNuevo As cWFSelectorGeneralAux_ = pAux
-        pAux = CType(Session("WFSelectorGeneral" & AuxC), cWFSelectorGeneralAux_)
+        pAux = CType(Session("WFSelectorGeneral" & NumVentana), cWFSelectorGeneralAux_)
         If pAux Is Nothing Then
             pAux = pAuxNuevo
             cUtilMisc.MensajeRedirect(pAux.pb_Com.GetWord("¬Debido a un tiempo de inactividad la sesión ha caducado. Si quiere continuar deberá identificarse de nuevo", Nothing), Response, Session, "", True, 0, False)
         Else
             pAux.ReabrirBD_()
-            pAux.vSesionName = "WFSelectorGeneral" & AuxC
+            pAux.vSesionName = "WFSelectorGeneral" & NumVentana
         End If
     End Sub
 
@@ -158,7 +158,7 @@ Public Class WFSelectorGeneral
         Dim BTNuevaVentana As New HtmlControls.HtmlInputButton
         BTNuevaVentana.Value = "Nueva ventana + "
         BTNuevaVentana.Attributes("class") = " btn btn-default PWButton "
-        BTNuevaVentana.Attributes("onclick") = "javascript:window.open('./WFSelectorGeneral.aspx?C=" & (AuxC + 1).ToString & "','','toolbar=0,menubar=0,resizable=1,scrollbars=1,fullscreen=0,location=0,directories=0,status=1');"
+        BTNuevaVentana.Attributes("onclick") = "javascript:window.open('./WFSelectorGeneral.aspx?C=" & (NumVentana + 1).ToString & "','','toolbar=0,menubar=0,resizable=1,scrollbars=1,fullscreen=0,location=0,directories=0,status=1');"
         BTNuevaVentana.Style("margin-left") = "5px"
 
         Dim BTEsquemaXML As New WebControls.Button
@@ -220,15 +220,15 @@ Public Class WFSelectorGeneral
     Protected Sub BT2Excel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         preventNewSession()
         Try
-            Dim Err As String = String.Empty
+            Dim PalabraProblema As String = String.Empty
 
-            If ComprobarPalabrASClaveSQL(TxtSql.Value.ToLower.Trim, NoUsar, Err) Then
-                DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & Err
+            If ComprobarPalabrASClaveSQL(TxtSql.Value.ToLower.Trim, NoUsar, PalabraProblema) Then
+                DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & PalabraProblema
                 Exit Sub
             End If
 
-            If ComprobarPalabrASClaveSQL(TxtSql.Value.ToLower.Trim, CuidadoCon, Err) Then
-                DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & Err
+            If ComprobarPalabrASClaveSQL(TxtSql.Value.ToLower.Trim, CuidadoCon, PalabraProblema) Then
+                DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & PalabraProblema
                 Exit Sub
             End If
 
@@ -252,7 +252,7 @@ Public Class WFSelectorGeneral
 
     Protected Sub ButtonRet_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonRet.Click
         preventNewSession()
-        pAux.T += 1
+        pAux.PulsacionesRet += 1
     End Sub
 
     Protected Sub ButtonConfirmar_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -378,21 +378,21 @@ Public Class WFSelectorGeneral
     Protected Sub ComprobarYEjecutarSQL()
         DivResultados.InnerText = String.Empty
         DivResultados.Controls.Clear()
-        Dim vLoco As String = TxtSql.Value
-        If IsNull(vLoco) Then
+        Dim vSql As String = TxtSql.Value
+        If IsNull(vSql) Then
 
         Else
             Try
-                Dim Err As String = ""
-                If ComprobarPalabrASClaveSQL(vLoco.ToLower.Trim, NoUsar, Err) Then
-                    DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & Err
+                Dim PalabraProblema As String = ""
+                If ComprobarPalabrASClaveSQL(vSql.ToLower.Trim, NoUsar, PalabraProblema) Then
+                    DivResultados.InnerText = "Esta SQL no puede ejecutarse. No está permitido ejecutar consultas con " & PalabraProblema
                     Exit Sub
                 End If
 
-                If ComprobarPalabrASClaveSQL(vLoco.ToLower.Trim, CuidadoCon, Err) Then
-                    ProbarSQLAntesDeEjecutar(vLoco)
+                If ComprobarPalabrASClaveSQL(vSql.ToLower.Trim, CuidadoCon, PalabraProblema) Then
+                    ProbarSQLAntesDeEjecutar(vSql)
                 Else
-                    EjecutarSQL(vLoco, True)
+                    EjecutarSQL(vSql, True)
                 End If
 
             Catch ex As Exception
@@ -404,15 +404,15 @@ Public Class WFSelectorGeneral
     Protected Sub CrearGrupoDeTablasDeResultados(ByRef sel As cSelectDataset_)
         If sel.Dataset Is Nothing Then Exit Sub
 
-        Dim arrr As New ArrayList
+        Dim FilasPorTabla As New ArrayList
         For Each DtB As DataTable In sel.Dataset.Tables
-            arrr.Add(DtB.Rows.Count)
+            FilasPorTabla.Add(DtB.Rows.Count)
         Next
 
         Dim i As Integer = 0
         For Each DtB As DataTable In sel.Dataset.Tables
             i += 1
-            CrearTablaDeResultados(DtB, DivResultados, i, arrr)
+            CrearTablaDeResultados(DtB, DivResultados, i, FilasPorTabla)
         Next
 
     End Sub
@@ -445,18 +445,18 @@ Public Class WFSelectorGeneral
                     li.Attributes("class") = " active PWformulario_menu_btn_pushed "
                 Else
 
-                    Dim auxLoco As String = ""
+                    Dim ScriptMostrarGrupo As String = ""
 
                     For j As Integer = 1 To Resumen.Count
-                        auxLoco &= " document.getElementById('GrupoResultados" & j.ToString & "').style.display="
+                        ScriptMostrarGrupo &= " document.getElementById('GrupoResultados" & j.ToString & "').style.display="
                         If j = i Then
-                            auxLoco &= "'block'; "
+                            ScriptMostrarGrupo &= "'block'; "
                         Else
-                            auxLoco &= "'none'; "
+                            ScriptMostrarGrupo &= "'none'; "
                         End If
                     Next
 
-                    li.Attributes("onclick") = auxLoco
+                    li.Attributes("onclick") = ScriptMostrarGrupo
 
                     li.Attributes("class") = " PWformulario_menu_btn "
 
@@ -544,7 +544,7 @@ Public Class WFSelectorGeneral
     Protected Class cWFSelectorGeneralAux_
         Inherits cAuxPage_
 
-        Public T As Integer = 0
+        Public PulsacionesRet As Integer = 0
         Public LastSQLHash As String = String.Empty
 
     End Class

@@ -262,7 +262,7 @@ Partial Public Class WUCCabeceraPrincipal3
 
         'Si hay errores los muestro
         If ColeccionDeErrores.Count > 0 Then
-            Dim msg As New Text.StringBuilder(pCCom.GetWord("¬Error en la carga de apartados", Nothing) & Chr(13) & Chr(10))
+            Dim msg As New Text.StringBuilder(pCCom.GetWord("¬Error en la carga de apartados", Nothing) & vbCrLf)
             For Each elemento As String In ColeccionDeErrores
                 msg.AppendLine(elemento)
             Next
@@ -361,8 +361,8 @@ Partial Public Class WUCCabeceraPrincipal3
         Dim r As cCalculo_ConFuncionesComoResultados = cCatalogFormulario.EjecutarBotonDeUnFormulario_(pCom, ElementoMenuFacil.BotonPlan.Id.ToString, ElementoMenuFacil.BotonPlan.IdFormulario, ElementoMenuFacil.BotonPlan.IdPadre.ToString, False, "", Nothing, Nothing)
         ElementoMenuFacil.PrimerVistazoAtributo.BaseDatos.Cerrar()
         Dim vFunc As New cEjecutorDeFuncionesResultado_Para_Usar_En_Web(pCom, Page, Nothing)
-        Dim Error1 As String = String.Empty
-        vFunc.EjecutarFuncionesResultado(r.FuncionesResultadoCalculo, Error1)
+        Dim sError As String = String.Empty
+        vFunc.EjecutarFuncionesResultado(r.FuncionesResultadoCalculo, sError)
     End Sub
 
 
@@ -383,7 +383,7 @@ Partial Public Class WUCCabeceraPrincipal3
 
     Protected ReadOnly Property MostrarMenuSiempre() As Boolean
         Get
-            Return pCCom.Get_ConfigValue2BoolValue("CONFIG_CABECERA_MISC", -1)
+            Return pCCom.Get_ConfigValue2BoolValue("CONFIG_CABECERA_MISC", True)
         End Get
     End Property
 
@@ -401,7 +401,7 @@ Partial Public Class WUCCabeceraPrincipal3
             AniadirResaltarBloques()
 
             If Not ProcesoEnVentanaNueva Then
-                Dim base1 As HtmlControls.HtmlGenericControl = Nothing
+                Dim ContenedorMenu As HtmlControls.HtmlGenericControl = Nothing
                 If pMostrarTabs Then
                     ' pTabs is a Collection, so pTabs(1) is its first tab. The menu is drawn when
                     ' there is more than one tab, when CONFIG_CABECERA_MISC forces it, or when the
@@ -409,16 +409,16 @@ Partial Public Class WUCCabeceraPrincipal3
                     If pTabs.Count > 1 Or MostrarMenuSiempre Or (pTabs.Count = 1 AndAlso CType(pTabs(1), WUCBarraPrincipal3_Tab).HijosEnTodosLosGrupos IsNot Nothing AndAlso CType(pTabs(1), WUCBarraPrincipal3_Tab).HijosEnTodosLosGrupos.Count > 0) Then
                         Dim c As cCabBarraRepositorio = cCabBarraRepositorio.GetApropitate_cCabBarraRepositorio(pCCom, Page, IdInfoTocado, Me.ID)
                         Dim ListaMenu As New List(Of WUCBarraPrincipal3_Tab)
-                        For Each Tab1 As WUCBarraPrincipal3_Tab In pTabs
-                            ListaMenu.Add(Tab1)
+                        For Each Pestania As WUCBarraPrincipal3_Tab In pTabs
+                            ListaMenu.Add(Pestania)
                         Next
-                        base1 = Me.bloque_menuPrincipal
-                        c.generarHtmlMenu_(Me.ID, Me.TabSeleccionado, ListaMenu, base1, 0, 10)
+                        ContenedorMenu = Me.bloque_menuPrincipal
+                        c.generarHtmlMenu_(Me.ID, Me.TabSeleccionado, ListaMenu, ContenedorMenu, 0, 10)
                     Else
-                        base1 = New HtmlControls.HtmlGenericControl("span")
+                        ContenedorMenu = New HtmlControls.HtmlGenericControl("span")
                     End If
                 Else
-                    base1 = New HtmlControls.HtmlGenericControl("span")
+                    ContenedorMenu = New HtmlControls.HtmlGenericControl("span")
                 End If
 
                 Me.AniadirNombreUsuario()
@@ -460,23 +460,23 @@ Partial Public Class WUCCabeceraPrincipal3
     ''' <param name="Session"></param>
     ''' <remarks></remarks>
     Public Sub Aniadir_procesos_desde_Variables_De_Sesion_(ByRef Session As System.Web.SessionState.HttpSessionState) 'Como entradas al menú principal
-        Dim f As Collection = CType(Session("COLECCION_DE_PROCESOS_ABIERTOS"), Collection)
-        If f Is Nothing Then Exit Sub
-        Dim c, i As String
+        Dim ProcesosAbiertos As Collection = CType(Session("COLECCION_DE_PROCESOS_ABIERTOS"), Collection)
+        If ProcesosAbiertos Is Nothing Then Exit Sub
+        Dim Url, Entrada As String
         Dim SessionParts() As String
         Dim IdProceso As String = String.Empty
         Dim desc As String = String.Empty
-        Dim uri As String = String.Empty
+        Dim Onclick As String = String.Empty
 
-        For Each i In f
-            If i Is Nothing Then Continue For
+        For Each Entrada In ProcesosAbiertos
+            If Entrada Is Nothing Then Continue For
             ' Entry format is "id|description|onclick". For example "42|Altas[%pipe%]Bajas" gives
             ' id 42, text "Altas|Bajas" and onclick
             ' location.href='./WFProceso.aspx?id=42&navigate=1'.
-            SessionParts = i.Split("|".ToCharArray)
+            SessionParts = Entrada.Split("|".ToCharArray)
             IdProceso = ""
             desc = ""
-            uri = ""
+            Onclick = ""
             If SessionParts.Length > 0 Then IdProceso = SessionParts(0)
             If SessionParts.Length > 1 Then
                 desc = SessionParts(1)
@@ -488,19 +488,19 @@ Partial Public Class WUCCabeceraPrincipal3
 
 
 
-            c = "./WFProceso.aspx?id=" & IdProceso & "&navigate=1"
+            Url = "./WFProceso.aspx?id=" & IdProceso & "&navigate=1"
             ' The credential for the default URL is created even when a custom onclick is
             ' supplied.
-            Me.pCCom.CrearCredencial(c, "")
+            Me.pCCom.CrearCredencial(Url, "")
 
             ' A third part, even an empty one, replaces the default navigation script.
             If SessionParts.Length > 2 Then
-                uri = SessionParts(2)
+                Onclick = SessionParts(2)
             Else
-                uri = "location.href='" & c & "';"
+                Onclick = "location.href='" & Url & "';"
             End If
 
-            AddProceso_(IdProceso, desc, desc, uri, "")
+            AddProceso_(IdProceso, desc, desc, Onclick, "")
 
         Next
     End Sub
@@ -520,51 +520,51 @@ Partial Public Class WUCCabeceraPrincipal3
     ''' <param name="Session"></param>
     ''' <remarks></remarks>
     Public Sub Aniadir_repositorios_desde_Variables_De_Sesion_(ByRef Session As System.Web.SessionState.HttpSessionState, ByVal RepositorioActivo As String)
-        Dim f As Collection = CType(Session("COLECCION_DE_REPOSITORIOS_ABIERTOS"), Collection)
-        If f Is Nothing Then Exit Sub
-        Dim c, z, a, b, d As String
+        Dim RepositoriosAbiertos As Collection = CType(Session("COLECCION_DE_REPOSITORIOS_ABIERTOS"), Collection)
+        If RepositoriosAbiertos Is Nothing Then Exit Sub
+        Dim Entrada, Onclick, Clave, Nombre, Url As String
         Dim SessionParts() As String
-        Dim IdProceso As String = String.Empty
+        Dim IdRepositorio As String = String.Empty
 
-        For Each c In f
-            If c Is Nothing Then Continue For
+        For Each Entrada In RepositoriosAbiertos
+            If Entrada Is Nothing Then Continue For
             ' Entry format is "id|key|name|url". The tab key is id & "|" & key, for example
             ' "7|A|Compras|./WFRepositorioForm.aspx?id=7" gives key "7|A" and name "Compras".
-            SessionParts = c.Split("|".ToCharArray)
-            IdProceso = ""
-            a = ""
-            b = ""
-            d = ""
+            SessionParts = Entrada.Split("|".ToCharArray)
+            IdRepositorio = ""
+            Clave = ""
+            Nombre = ""
+            Url = ""
             If SessionParts.Length > 0 Then
-                IdProceso = SessionParts(0)
+                IdRepositorio = SessionParts(0)
 
             End If
             ' In VB an empty string equals Nothing. When RepositorioActivo is Nothing, entries
             ' with an empty id are skipped as well.
-            If IdProceso = RepositorioActivo Then
+            If IdRepositorio = RepositorioActivo Then
                 Continue For
             End If
             If SessionParts.Length > 1 Then
-                a = SessionParts(1)
+                Clave = SessionParts(1)
             End If
             If SessionParts.Length > 2 Then
-                b = SessionParts(2)
+                Nombre = SessionParts(2)
             Else
-                b = IdProceso
+                Nombre = IdRepositorio
             End If
             If SessionParts.Length > 3 Then
-                d = SessionParts(3)
+                Url = SessionParts(3)
             End If
 
             ' "[%pipe%]" is the escape for a literal "|" inside the name, restored after
             ' splitting.
-            b = b.Replace("[%pipe%]", "|")
-            pCCom.CrearCredencial(d, "")
+            Nombre = Nombre.Replace("[%pipe%]", "|")
+            pCCom.CrearCredencial(Url, "")
 
-            z = "location.href='" & d & "';"
+            Onclick = "location.href='" & Url & "';"
 
 
-            AddProceso_(IdProceso & "|" & a, b, b, z, "")
+            AddProceso_(IdRepositorio & "|" & Clave, Nombre, Nombre, Onclick, "")
 
         Next
     End Sub
@@ -1429,11 +1429,11 @@ Partial Public Class WUCCabeceraPrincipal3
             css.Append(vbTab)
             css.AppendLine("</div>")
             ' asigna la ejecución inicial de cuenta de PV o Plan (con PV en PV)
-            TODO_MenuFacilJavascript &= "document.getElementById('menuFacil_boton" & boton.Id & "_numero').innerHTML = Ajax_MenuFacilBotonEjecutarCuentaPrimerVistazoAtributo(" & boton.Id & ");" & vbCrLf
+            pMenuFacilJavascript &= "document.getElementById('menuFacil_boton" & boton.Id & "_numero').innerHTML = Ajax_MenuFacilBotonEjecutarCuentaPrimerVistazoAtributo(" & boton.Id & ");" & vbCrLf
 
         Next
         css.AppendLine("<script>")
-        css.AppendLine(TODO_MenuFacilJavascript)
+        css.AppendLine(pMenuFacilJavascript)
         css.AppendLine("</script>")
         css.Append("</div>")
 
@@ -1451,7 +1451,7 @@ Partial Public Class WUCCabeceraPrincipal3
     ''' Collects one counter-loading statement per menu button. It is written into the menu's script
     ''' block at the end of AniadirMenuFacil and is only ever appended to.
     ''' </summary>
-    Protected TODO_MenuFacilJavascript As String = String.Empty
+    Protected pMenuFacilJavascript As String = String.Empty
 
     Public Sub AniadirBuscador()
         Me.CPbusqueda.Attributes("title") = pCCom.GetWord("¬Buscar", Nothing)
@@ -1519,12 +1519,12 @@ Partial Public Class WUCCabeceraPrincipal3
                     ' The last crumb is plain text with class active; earlier ones are links.
                     If Contador = pMigasDePan.Count Then
                         'Último, sin enlace
-                        Dim li As New HtmlControls.HtmlGenericControl("span")
+                        Dim span_miga As New HtmlControls.HtmlGenericControl("span")
 
-                        li.Attributes("class") = "active"
-                        li.InnerText = oNodo.Texto
+                        span_miga.Attributes("class") = "active"
+                        span_miga.InnerText = oNodo.Texto
 
-                        CPTitulo.Controls.Add(li)
+                        CPTitulo.Controls.Add(span_miga)
                     Else
                         Dim span_titcont2 As New HtmlControls.HtmlGenericControl("span")
                         span_titcont2.InnerText = oNodo.Texto
@@ -1532,10 +1532,6 @@ Partial Public Class WUCCabeceraPrincipal3
                             span_titcont2.Attributes("class") = "link"
                             span_titcont2.Attributes("onclick") = "javascript:SeleccionarItemXMgP(" & cUtilCadena.Str2JavascriptParametro(oNodo.Clave, "'") & ")"
                         End If
-
-                        If oNodo.Seleccionable Then span_titcont2.Attributes("class") = "link"
-                        span_titcont2.InnerText = oNodo.Texto
-                        If oNodo.Seleccionable Then span_titcont2.Attributes("onclick") = "javascript:SeleccionarItemXMgP(" & cUtilCadena.Str2JavascriptParametro(oNodo.Clave, "'") & ")"
                         CPTitulo.Controls.Add(span_titcont2)
                     End If
                 Next
@@ -1584,7 +1580,7 @@ Partial Public Class WUCCabeceraPrincipal3
                 If pCCom.DesarrolloActivo Then
                     Dim pUsr As New cUsuario(pCCom.BaseDatos)
                     Dim LoginDesarrollo As New cLogin(pCCom, Me.Request)
-                    Dim st1 As String
+                    Dim PaginaDeInicio As String
                     If pUsr.LoadXDNI(l_Usuario) Then
 
                         If LoginDesarrollo.ValidarLogin_XDNI(pUsr.DNI, l_Pwd, "PLANWEB", "", "PLANWEB.developer", False, False, Msg, "ASPX_DEFAULT") Then
@@ -1600,11 +1596,11 @@ Partial Public Class WUCCabeceraPrincipal3
                             pCCom.OrganigramaAreas(False).CargarTodasLasAreas(True)
                             pCCom.CargarConfiguracionYVisibilidades(System.Configuration.ConfigurationManager.AppSettings, False)
 
-                            st1 = pCCom.Get_ConfigValue2String("CONFIG_PAGINA_DE_INICIO", "./WFInicioform.aspx")
-                            pCCom.CrearCredencial(st1, "")
+                            PaginaDeInicio = pCCom.Get_ConfigValue2String("CONFIG_PAGINA_DE_INICIO", "./WFInicioform.aspx")
+                            pCCom.CrearCredencial(PaginaDeInicio, "")
                             ' Passing False does not end the response, so no abort exception
                             ' reaches the Catch block below.
-                            Me.Response.Redirect(st1, False)
+                            Me.Response.Redirect(PaginaDeInicio, False)
                         Else
                             cUtilMisc.sMensajeAlert(pCCom.GetWord("¬El usuario no tiene acceso a la aplicación", Nothing), "DivLoginDev_submit_Click", cApunteGen.eTiposDeAlert.Err, Page, "MyBody")
                             Exit Sub
@@ -1632,9 +1628,9 @@ Partial Public Class WUCCabeceraPrincipal3
                 pCCom.ResetearOpciones()
                 pCCom.MiDesarrollador = d
                 Session.Add("VariablesGlobales", pCCom)
-                Dim st1 As String = pCCom.Get_ConfigValue2String("CONFIG_PAGINA_DE_INICIO", "./WFInicioform.aspx")
-                pCCom.AniadirURLHabitualParaControlDeCredenciales(st1)
-                Me.Response.Redirect(st1, False)
+                Dim PaginaDeInicio As String = pCCom.Get_ConfigValue2String("CONFIG_PAGINA_DE_INICIO", "./WFInicioform.aspx")
+                pCCom.AniadirURLHabitualParaControlDeCredenciales(PaginaDeInicio)
+                Me.Response.Redirect(PaginaDeInicio, False)
             End If
         Catch ex As Exception
             cUtilMisc.MensajeAlert(ex, pCCom, "DivLoginDev_submit_DesconectarUs", cApunteGen.eTiposDeAlert.Err, Page, "MyBody")
@@ -1782,16 +1778,16 @@ Partial Public Class WUCCabeceraPrincipal3
     Protected Sub BtnLanzador_Click(sender As Object, e As EventArgs)
         Dim Par As String = String.Empty
         Dim pFormuComprueba As cCatalogFormulario = Nothing
-        Dim AccionRepositorio As String = CType(sender, Button).ID
+        Dim IdBoton As String = CType(sender, Button).ID
         Try
 
             ' BTLanzadorCab must be tested before BTLanzador because the second is a prefix of the
             ' first. If the order is swapped, a header launcher ID like BTLanzadorCab5 would match
             ' BTLanzador. It would then become Par "Cab5" and look in the wrong form.
-            If AccionRepositorio.StartsWith("BTLanzadorCab") Then
+            If IdBoton.StartsWith("BTLanzadorCab") Then
                 Par = CType(sender, Button).ID.Replace("BTLanzadorCab", String.Empty)
                 pFormuComprueba = pFormularioCabecera
-            ElseIf AccionRepositorio.StartsWith("BTLanzador") Then
+            ElseIf IdBoton.StartsWith("BTLanzador") Then
                 Par = CType(sender, Button).ID.Replace("BTLanzador", String.Empty)
                 pFormuComprueba = pFormularioLanzadores
             Else
