@@ -88,12 +88,12 @@ Public Class WEndSession
             If objCultura IsNot Nothing Then
                 ' A browser language of "en-US" gives "en", so texts load from "textoen".
                 Dim idioma As String = objCultura.IetfLanguageTag.Split("-")(0).ToLower.Trim
-                Dim hilo As New cSysIdioma(MiCom.BaseDatos, False, 1)
+                Dim objIdioma As New cSysIdioma(MiCom.BaseDatos, False, 1)
                 Dim region As String = String.Empty
-                If hilo.CargarIdioma("texto" & idioma, Nothing) Then
-                    Msj2.InnerText = hilo.GetTextoIdioma("¬Debido a un tiempo de inactividad la sesión ha caducado. Si quiere continuar deberá identificarse de nuevo", Nothing, "")
-                    continuar.Value = hilo.GetTextoIdioma("¬Continuar", Nothing, "")
-                    cerrar.Value = hilo.GetTextoIdioma("¬Cerrar", Nothing, "")
+                If objIdioma.CargarIdioma("texto" & idioma, Nothing) Then
+                    Msj2.InnerText = objIdioma.GetTextoIdioma("¬Debido a un tiempo de inactividad la sesión ha caducado. Si quiere continuar deberá identificarse de nuevo", Nothing, "")
+                    continuar.Value = objIdioma.GetTextoIdioma("¬Continuar", Nothing, "")
+                    cerrar.Value = objIdioma.GetTextoIdioma("¬Cerrar", Nothing, "")
                 End If
             End If
         End If

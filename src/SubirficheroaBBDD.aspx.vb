@@ -43,8 +43,7 @@ Public Class SubirFicheroABBDD
                 Dim sr As Stream = Nothing
                 Dim buffd As Byte()
                 Dim bytesread As Integer
-                Dim [partial]() As Byte
-                Dim StrConEnc As String
+                Dim Contenido() As Byte
                 Dim cnn As SqlConnection
                 Dim cmd As SqlCommand
                 Dim Limit As Integer
@@ -62,27 +61,25 @@ Public Class SubirFicheroABBDD
                         ReDim buffd(Limit)
                         bytesread = sr.Read(buffd, 0, buffd.Length)
 
-                        ReDim [partial](bytesread - 1)
-                        Array.Copy(buffd, [partial], bytesread)
+                        ReDim Contenido(bytesread - 1)
+                        Array.Copy(buffd, Contenido, bytesread)
 
                         Do
                             bytesread = sr.Read(buffd, 0, buffd.Length)
-                            ReDim Preserve [partial]([partial].Length + bytesread - 1)
-                            Array.Copy(buffd, 0, [partial], [partial].Length - bytesread, bytesread)
+                            ReDim Preserve Contenido(Contenido.Length + bytesread - 1)
+                            Array.Copy(buffd, 0, Contenido, Contenido.Length - bytesread, bytesread)
 
                         Loop While bytesread > 0
                         sr.Close()
                         wResponse.Close()
 
-                        If [partial].Length > 0 Then
+                        If Contenido.Length > 0 Then
 
-                            StrConEnc = cCom.BaseDatos.ConnectionString.ToString()
-
-                            cnn = New SqlConnection(StrConEnc)
+                            cnn = New SqlConnection(cCom.BaseDatos.ConnectionString)
 
                             cmd = New SqlCommand("update " & CitarIdentificador(Tablae) & " set " & CitarIdentificador(NomCol_Fic) & "=@fichero, " & CitarIdentificador(NomCol_Nom) & "=@nombre where " & CitarIdentificador(NomCondCol) & "=@condicion", cnn)
 
-                            cmd.Parameters.Add("@fichero", SqlDbType.Image).Value = [partial]
+                            cmd.Parameters.Add("@fichero", SqlDbType.Image).Value = Contenido
                             cmd.Parameters.Add("@nombre", SqlDbType.NVarChar).Value = NomFich
                             cmd.Parameters.Add("@condicion", SqlDbType.NVarChar).Value = NomCondVal
 
@@ -132,8 +129,8 @@ Public Class SubirFicheroABBDD
     End Function
 
     Private Sub CargaInicial(Optional aKey As String = Nothing, Optional OmitCryp As Boolean = False)
-        Dim Key As String = ""
-        cCom = cUtilMisc.Inicializar_ComunAreaYBD_(Request.PhysicalApplicationPath, System.Configuration.ConfigurationManager.AppSettings, Key, aKey,, OmitCryp)
+        Dim Mensaje As String = ""
+        cCom = cUtilMisc.Inicializar_ComunAreaYBD_(Request.PhysicalApplicationPath, System.Configuration.ConfigurationManager.AppSettings, Mensaje, aKey,, OmitCryp)
         If cCom Is Nothing Then
             Response.End()
             Exit Sub

@@ -42,14 +42,14 @@ Public Class WFInfo
 
         If (Request.QueryString("exception") = "1") Then
 
-            Dim x As Exception = CType(Session("UltimaExcepcion"), Exception)
+            Dim UltimaExcepcion As Exception = CType(Session("UltimaExcepcion"), Exception)
             ' Removed so a stored exception is shown only once; if none is stored, the
             ' query-string message is handled instead.
             Session.Remove("UltimaExcepcion")
 
-            If Not x Is Nothing Then
-                MensajeRecibido = x.Message
-                MensajeMostrado = "Se ha producido una excepción:" & System.Environment.NewLine & " Mensaje: " & x.Message.ToString
+            If Not UltimaExcepcion Is Nothing Then
+                MensajeRecibido = UltimaExcepcion.Message
+                MensajeMostrado = "Se ha producido una excepción:" & System.Environment.NewLine & " Mensaje: " & UltimaExcepcion.Message
                 Me.ShowMsj(MensajeRecibido, MensajeMostrado)
                 GoTo fin
             End If

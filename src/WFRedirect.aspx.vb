@@ -7,18 +7,18 @@ Public Class WFRedirect
             If Not cUtilCadena.IsNull(Request.QueryString("rwait")) Then
                 DivCapaRecarga.Style("display") = "block"
             End If
-            Dim Est As String
+            Dim Direccion As String
             Dim ix As Integer
-            Est = Request.Url.ToString
-            ix = Est.ToLower.IndexOf("?url=")
+            Direccion = Request.Url.ToString
+            ix = Direccion.ToLower.IndexOf("?url=")
             If ix < 0 Then
-                ix = Est.ToLower.IndexOf("&url=")
+                ix = Direccion.ToLower.IndexOf("&url=")
             End If
             If ix > 0 Then
-                Est = Est.Substring(ix + 5, Est.Length - 5 - ix)
+                Direccion = Direccion.Substring(ix + 5, Direccion.Length - 5 - ix)
                 Dim Destino As Uri = Nothing
-                If Uri.TryCreate(Request.Url, Est.Replace("\", "/"), Destino) AndAlso Destino.GetLeftPart(UriPartial.Authority) = Request.Url.GetLeftPart(UriPartial.Authority) Then
-                    MyBody.Attributes("onload") = "location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Est) & "';"
+                If Uri.TryCreate(Request.Url, Direccion.Replace("\", "/"), Destino) AndAlso Destino.GetLeftPart(UriPartial.Authority) = Request.Url.GetLeftPart(UriPartial.Authority) Then
+                    MyBody.Attributes("onload") = "location.href='" & System.Web.HttpUtility.JavaScriptStringEncode(Direccion) & "';"
                 End If
             End If
         Catch ex As Exception

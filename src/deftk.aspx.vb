@@ -69,9 +69,9 @@ Partial Public Class deftk
 
                 Dim Login As New cLogin(MiCom, Request)
                 Login.ForzarCambioPassword = True
-                Dim Oem = New cEmpleado(MiCom)
-                If Not Oem.LoadXContrato(MiToken.Contrato) Then ErrorRedirect(MiCom.GetWord(MiCom.GetWord("¬TOKENCONTROL Acceso no permitido"))) : Exit Sub
-                Login.Ultimo_Login = Oem.NbAlias
+                Dim MiEmpleado = New cEmpleado(MiCom)
+                If Not MiEmpleado.LoadXContrato(MiToken.Contrato) Then ErrorRedirect(MiCom.GetWord(MiCom.GetWord("¬TOKENCONTROL Acceso no permitido"))) : Exit Sub
+                Login.Ultimo_Login = MiEmpleado.NbAlias
 
                 Dim auxLogin As New cDefaultAux_
                 auxLogin.Log = Login
@@ -85,20 +85,20 @@ Partial Public Class deftk
             Exit Sub
         End If
 
-        Dim ph1 As String = String.Empty
-        Dim ph2 As String = String.Empty
+        Dim Donde As String = String.Empty
+        Dim AliasUsuario As String = String.Empty
 
         ' A reused session logs under the "(s)" marker with the session employee's alias. A new
         ' session loads the user from the token's contract and fills MiCom first.
         If SesionAbierta Then
-            ph1 = "ValidacionXToken(s):"
-            ph2 = MiCom.MiEmpleadoObject.NbAlias
+            Donde = "ValidacionXToken(s):"
+            AliasUsuario = MiCom.MiEmpleadoObject.NbAlias
         Else
             Dim MiUsuario = New cUsuario(MiCom.BaseDatos)
             If Not MiUsuario.LoadXContrato(MiToken.Contrato) Then Mensaje = MiCom.GetWord("¬TOKENCONTROL Acceso no permitido") : ErrorRedirect(Mensaje) : Exit Sub
 
-            ph1 = "ValidacionXToken"
-            ph2 = MiUsuario.UserAlias
+            Donde = "ValidacionXToken"
+            AliasUsuario = MiUsuario.UserAlias
 
             MiCom.BuscarDatosGenerales_ConPersonalId_(MiUsuario.DNI)
             MiCom.OrganigramaAreas.CargarTodasLasAreas()
@@ -112,7 +112,7 @@ Partial Public Class deftk
         If Not IniciarApliacion(Me, MiCom, Mensaje) Then ErrorRedirect(MiCom.GetWord(Mensaje)) : Exit Sub
 
         MiToken.SetUsoToken()
-        MiCom.Log(GeneraTrazaLogin___(Me, ph1 + "|" + MiToken.ClaveToken, ph2, Mensaje), "LOGINOK")
+        MiCom.Log(GeneraTrazaLogin___(Me, Donde + "|" + MiToken.ClaveToken, AliasUsuario, Mensaje), "LOGINOK")
 
         If Not MiToken.EjecutarAccionToken(Mensaje, Me) Then ErrorRedirect(MiCom.GetWord(Mensaje)) : Exit Sub
 
