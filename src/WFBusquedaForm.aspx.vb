@@ -100,7 +100,7 @@ Partial Class WFBusquedaForm
 
             pAux.pb_Com = PrepararPagina_(OO:=Me, PreferenciasDeUsuario:=PreferenciasDeUsuario,
                                           pTraducirJS_:=True,
-                                          pScrJavascript:="./JsLibs/Paginas/JSBusquedaForm.js")
+                                          pScrJavascript:="./JsLibs/paginas/JSBusquedaForm.js")
 
             pAux.vSesionName = "WFBusquedaForm"
 
