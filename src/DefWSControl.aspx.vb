@@ -199,6 +199,9 @@ Public Class defwscontrol
 
 
     Protected Sub Page_LoadComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LoadComplete
+        If Response.IsRequestBeingRedirected Then
+            Exit Sub
+        End If
         Dim sTicket As String = Request.QueryString("session")
         Dim sError As String = ""
         Try
